@@ -1,0 +1,75 @@
+using System;
+
+namespace SVGDOM
+{
+	/// <summary>
+	/// Clock-value	:=  	( Full-clock-value | Partial-clock-value | Timecount-value )
+	/// Timecount-value	:=	Timecount ("." Fraction)? (Metric)?
+	/// Metric	:=	"h" | "min" | "s" | "ms"
+	/// Timecount	:=	DIGIT+
+	/// Fraction	:=	DIGIT+
+	/// DIGIT	:=	( "0" | "1" | "2" | "3" | "4" | "5" | "6" | "7" | "8" | "9" )
+	/// </summary>
+	internal class CSVGClockValue
+	{
+		private float								_value					= 0.0f;
+		private string								_valueAsString			= null;
+
+		/// <summary>
+		/// Seconds take precedence unless the text ends in "ms"; "1500ms" gives 1.5 and "2s" gives
+		/// 2.
+		/// </summary>
+		private void ExtractValues()
+		{
+			// String.Trim returns a new string, so this call leaves _valueAsString unchanged.
+			_valueAsString.Trim();
+			if (_valueAsString.EndsWith("s")==true && _valueAsString.EndsWith("ms")==false)
+			{
+				// value should be in seconds
+				string							tws					= _valueAsString.Replace("s", "");
+				tws.Trim();
+				_value											= System.Convert.ToSingle(tws);
+				return;
+			}
+			if(_valueAsString.EndsWith("ms")==true)
+			{
+				// value should be in milliseconds
+				string							tws					= _valueAsString.Replace("ms", "");
+				tws.Trim();
+				_value											= System.Convert.ToSingle(tws);
+				// adjust for milliseconds
+				_value											/= 1000.0f;
+				return;
+			}
+			// Values ending in "media" are stored as -1 to stand for the media duration.
+			if (_valueAsString.EndsWith("media") == true) // -1 indicates media duration
+			{
+				_value											= -1;
+				return;
+			}
+			// no symbols found, let's just take the value as seconds
+			_value												= System.Convert.ToSingle(_valueAsString);
+		}
+
+		public float value
+		{
+			get{return _value;}
+			set
+			{
+				_value										= value;
+			}
+		}
+
+		// setting this value will extract specific value information from the string
+		public string valueAsString
+		{
+			get{return _valueAsString;}
+			set
+			{
+				_valueAsString							= value;
+				// Parses immediately, so setting an unparseable string throws from the setter.
+				ExtractValues();
+			}
+		}
+	};
+}

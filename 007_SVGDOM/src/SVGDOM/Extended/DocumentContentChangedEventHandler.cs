@@ -1,0 +1,10 @@
+using System.Xml;
+
+namespace SVGDOM.Extended
+{
+	/// <summary>
+	/// Summary description for DocumentContentChanged.
+	/// </summary>
+	public delegate void DocumentContentChangedEventHandler(XmlNode node);
+
+}

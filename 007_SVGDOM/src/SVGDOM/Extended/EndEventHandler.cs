@@ -1,0 +1,7 @@
+namespace SVGDOM.Extended
+{
+	/// <summary>
+	/// Summary description for EndEventHandler.
+	/// </summary>
+	public delegate bool EndEventHandler();
+}

@@ -1,0 +1,10 @@
+namespace SVGDOM
+{ 
+	/// <summary>
+	/// Relative horizontal line segment carrying just the x offset.
+	/// </summary>
+	public interface ISvgPathSegLinetoHorizontalRel : ISvgPathSeg
+	{
+		float x { set; get;}
+	}
+}

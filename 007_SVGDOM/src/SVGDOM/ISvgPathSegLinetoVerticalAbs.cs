@@ -1,0 +1,10 @@
+namespace SVGDOM
+{	
+	/// <summary>
+	/// Absolute vertical line segment carrying just the target y.
+	/// </summary>
+	public interface ISvgPathSegLinetoVerticalAbs : ISvgPathSeg
+	{
+		float y { set; get;}
+	}
+}

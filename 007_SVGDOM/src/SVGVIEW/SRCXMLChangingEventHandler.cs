@@ -1,0 +1,7 @@
+namespace SVGVIEW
+{
+	/// <summary>
+	/// Summary description for SRCXMLChangingEventHandler.
+	/// </summary>
+	public delegate void SRCXMLChangingEventHandler(string xml,ref bool bCancel);
+}
