@@ -156,6 +156,10 @@ namespace Jalterel.Drawing.Imaging.Effects
 
 			switch (_gradientType) {
 				case AlphaGradientType.Linear:
+					if (_points == null) {
+						// Built with no points: the gradient runs across the whole image, left to right.
+						_points = new Point[] { new Point (0, 0), new Point (image.Width - 1, 0) };
+					}
 					if (_blend == null)	{
 						// A Linear run with no Blend gets a 0→1 blend stored in _blend, so later
 						// runs of this instance reuse it instead of the colours.
