@@ -211,10 +211,9 @@ Public Class Background
                         reader.ReadStartElement()
                         Crypted = reader.ReadContentAsBoolean()
                         reader.ReadEndElement()
-                    ' Read advances a single node, so the children of an unrecognized element
-                    ' are then visited by this loop in turn.
+                    ' Skip passes over an unrecognized element together with its children.
                     Case Else
-                        reader.Read()
+                        reader.Skip()
                 End Select
             End If
         End While

@@ -15,7 +15,7 @@ Public Class CompilationDocument
             Dim xmls As System.Xml.Serialization.XmlSerializer = _
                 New System.Xml.Serialization.XmlSerializer(GetType(CompilationProject))
 
-            fs = New System.IO.FileStream(file, System.IO.FileMode.Open)
+            fs = New System.IO.FileStream(file, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Dim xr As XmlTextReader = New XmlTextReader(fs)
             ' Stops the reader from fetching external DTDs or entities that the file
             ' references.

@@ -383,9 +383,8 @@ Public Class DropShadowBitmapEffect
                         Softness = reader.ReadContentAsFloat()
                         reader.ReadEndElement()
                     Case Else
-                        ' Read steps one node, so the children of an unknown element are
-                        ' visited by this loop in turn.
-                        reader.Read()
+                        ' Skip passes over an unknown element together with its children.
+                        reader.Skip()
                 End Select
             End If
         End While
