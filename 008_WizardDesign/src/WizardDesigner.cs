@@ -286,13 +286,8 @@ namespace Wizard.Design
 			}
 			catch (Exception ex)
 			{
-                if (_wizardControl.Pages.Count > 0)
-                    MessageBox.Show(ex.Message, Application.ProductName,
-                        MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
-                else
-                    MessageBox.Show("There are no Pages to remove!",
-						Application.ProductName, MessageBoxButtons.OK,
-						MessageBoxIcon.Asterisk);
+                MessageBox.Show(ex.Message, Application.ProductName,
+                    MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 			}
 		}
 		
