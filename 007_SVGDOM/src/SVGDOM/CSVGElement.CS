@@ -397,6 +397,46 @@ namespace SVGDOM
 			}
 		}
 
+		public string id
+		{
+			get
+			{
+				return this.Id;
+			}
+			set
+			{
+				this.Id = value;
+			}
+		}
+
+		public string styleString
+		{
+			get
+			{
+				return this.GetAttribute("style");
+			}
+			set
+			{
+				this.SetAttribute("style", value);
+			}
+		}
+
+		/// <summary>
+		/// Sets the owner's viewBox to this element's bounding box, as a link to #id does.
+		/// </summary>
+		public void scrollIntoView()
+		{
+			CSVGLocatableObject locObj = this as CSVGLocatableObject;
+			if ((locObj != null) && (OwnerSVGElement != null))
+			{
+				ISvgRect bbRect = locObj.getBBox();
+				OwnerSVGElement.viewBox.animVal.x = bbRect.x;
+				OwnerSVGElement.viewBox.animVal.y = bbRect.y;
+				OwnerSVGElement.viewBox.animVal.width = bbRect.width;
+				OwnerSVGElement.viewBox.animVal.height = bbRect.height;
+			}
+		}
+
 		public string Xmlbase
 		{
 			get

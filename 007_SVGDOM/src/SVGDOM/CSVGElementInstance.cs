@@ -1,4 +1,5 @@
 using System;
+using SVGDOM.Extended;
 
 namespace SVGDOM
 {
@@ -40,6 +41,17 @@ namespace SVGDOM
 		public ISvgElementInstance nextSibling {get {return null;}}
 		public ISvgElementInstance parentNode {get {return null;}}
 		public ISvgElementInstance previousSibling {get {return null;}}
+
+		// MouseEvents members: the handlers go to the corresponding element, which is the one drawn and hit.
+		private MouseEvents Events {get {return _svgElement as MouseEvents;}}
+		public event MouseClickEventHandler MouseClick {add {Events.MouseClick += value;} remove {Events.MouseClick -= value;}}
+		public event MouseDoubleClickEventHandler MouseDoubleClick {add {Events.MouseDoubleClick += value;} remove {Events.MouseDoubleClick -= value;}}
+		public event MouseDownEventHandler MouseDown {add {Events.MouseDown += value;} remove {Events.MouseDown -= value;}}
+		public event MouseMoveEventHandler MouseMove {add {Events.MouseMove += value;} remove {Events.MouseMove -= value;}}
+		public event MouseOutEventHandler MouseOut {add {Events.MouseOut += value;} remove {Events.MouseOut -= value;}}
+		public event MouseOverEventHandler MouseOver {add {Events.MouseOver += value;} remove {Events.MouseOver -= value;}}
+		public event MouseUpEventHandler MouseUp {add {Events.MouseUp += value;} remove {Events.MouseUp -= value;}}
+		public bool BubbleEvents {get {return Events.BubbleEvents;} set {Events.BubbleEvents = value;}}
 	}
 
 	/// <summary>

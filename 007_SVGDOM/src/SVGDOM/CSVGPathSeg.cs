@@ -1,4 +1,3 @@
-using DOM = System.Xml;
 
 namespace SVGDOM 
 {

@@ -1,5 +1,5 @@
 using System;
-using DOM = System.Xml;
+using System.Xml;
 using System.Collections.Specialized;
 using System.Drawing.Drawing2D;
 using SVGDOM.Extended;
@@ -19,7 +19,7 @@ namespace SVGDOM
 		private ISvgAnimatedLength _y;
 		internal float translateX = 0.0F;
 		internal float translateY = 0.0F;
-		public CSVGPatternElement(string prefix, string localName, string namespaceURI, DOM.XmlDocument doc)
+		public CSVGPatternElement(string prefix, string localName, string namespaceURI, XmlDocument doc)
 			: base(prefix, localName, namespaceURI, doc)
 		{
 			// Created at once, so viewBox is never null even without a viewBox attribute.

@@ -1,5 +1,5 @@
 using System;
-using DOM = System.Xml;
+using System.Xml;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Collections.Specialized;
@@ -20,7 +20,7 @@ namespace SVGDOM
 		/// Guards the lazy build of _graphicspath.
 		/// </summary>
 		internal System.Threading.Mutex mutexPointInElem;
-		public CSVGPolygonElement(string prefix, string localName, string namespaceURI, DOM.XmlDocument doc)
+		public CSVGPolygonElement(string prefix, string localName, string namespaceURI, XmlDocument doc)
 			: base(prefix, localName, namespaceURI, doc)
 		{
 			mutexPointInElem = new System.Threading.Mutex();

@@ -9,6 +9,54 @@ namespace SVGDOM
 		private float _width;
 		public float _x;
 		private float _y;
+		public float bottom
+		{
+			get
+			{
+				return _y + _height;
+			}
+			set
+			{
+				_height = value - _y;
+			}
+		}
+
+		public float left
+		{
+			get
+			{
+				return _x;
+			}
+			set
+			{
+				_x = value;
+			}
+		}
+
+		public float right
+		{
+			get
+			{
+				return _x + _width;
+			}
+			set
+			{
+				_width = value - _x;
+			}
+		}
+
+		public float top
+		{
+			get
+			{
+				return _y;
+			}
+			set
+			{
+				_y = value;
+			}
+		}
+
 		public float height
 		{
 			get

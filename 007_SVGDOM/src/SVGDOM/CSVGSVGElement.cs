@@ -754,32 +754,32 @@ namespace SVGDOM {
 
         internal void OnMouseClick(System.Xml.XmlElement target, MouseEventArgsF evtArgs)
         {
-            if (MouseClick != null) MouseClick((object)target, evtArgs);
+            if (MouseClick != null) MouseClick(target, evtArgs);
         }
 
         internal void OnMouseDoubleClick(System.Xml.XmlElement target, MouseEventArgsF evtArgs)
         {
-            if (MouseDoubleClick != null) MouseDoubleClick((object)target, evtArgs);
+            if (MouseDoubleClick != null) MouseDoubleClick(target, evtArgs);
         }
 
         internal void OnMouseDown(System.Xml.XmlElement target, MouseEventArgsF evtArgs)
         {
-            if (MouseDown != null) MouseDown((object)target, evtArgs);
+            if (MouseDown != null) MouseDown(target, evtArgs);
         }
 
         internal void OnMouseMove(System.Xml.XmlElement target, MouseEventArgsF evtArgs)
         {
-            if (MouseMove != null) MouseMove((object)target, evtArgs);
+            if (MouseMove != null) MouseMove(target, evtArgs);
         }
 
         internal void OnMouseOver(System.Xml.XmlElement target, MouseEventArgsF evtArgs)
         {
-            if (MouseOver != null) MouseOver((object)target, evtArgs);
+            if (MouseOver != null) MouseOver(target, evtArgs);
         }
 
         internal void OnMouseUp(System.Xml.XmlElement target, MouseEventArgsF evtArgs)
         {
-            if (MouseUp != null) MouseUp((object)target, evtArgs);
+            if (MouseUp != null) MouseUp(target, evtArgs);
         }
 
         public void pauseAnimations()
@@ -871,11 +871,11 @@ namespace SVGDOM {
                 for (int i = 0; i < nodeList.Count; i++)
                 {
                     CSVGScriptElement element = nodeList[i] as CSVGScriptElement;
-                    if ((!view.EnableDotNetScript) && (element.codeType == CodeType.cs))
+                    if ((!view.EnableDotNetScript) && (element.codeType == CodeType.CSharp))
                     {
                         continue;
                     }
-                    if ((!view.EnableJScriptScript) && (element.codeType != CodeType.cs))
+                    if ((!view.EnableJScriptScript) && (element.codeType != CodeType.CSharp))
                     {
                         continue;
                     }

@@ -14,8 +14,6 @@ namespace SVGDOM {
 
     using SVGDOM;
     using DOM;
-    using W3C.DOM;
-    using W3C.SVG;
 
     [ComVisible(false)]
     internal class CSVGScriptElement : CSVGElement, ISvgScriptElement, ISvgURIReference, ISvgExternalResourcesRequired {

@@ -5,10 +5,8 @@ namespace SVGDOM {
     using System.Windows.Forms;
     using System.Xml;
 
-    using W3C.SVG;
 
     using DOM;
-    using W3C.DOM;
 
     /// <summary>
     /// Represents the SVG &lt;set&gt; element

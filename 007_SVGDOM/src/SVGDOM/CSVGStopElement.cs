@@ -5,10 +5,8 @@ namespace SVGDOM {
     using System.Xml;
 
     using SVGDOM;
-    using W3C.SVG;
 
     using DOM;
-    using W3C.DOM;
 
     /// <summary>
     /// Represents the SVG &lt;stop&gt; element

@@ -4,7 +4,6 @@ namespace SVGDOM {
     using System.Runtime.InteropServices;
 
     using SVGDOM;
-    using W3C.SVG;
 
     /// <summary>
     /// Represents an SVG list of strings

@@ -87,6 +87,26 @@ namespace SVGDOM
 		}
 
 
+		public string className
+		{
+			get
+			{
+				return GetAttribute("class");
+			}
+			set
+			{
+				SetAttribute("class", value);
+			}
+		}
+
+		public ICssStyleDeclaration style
+		{
+			get
+			{
+				return Style;
+			}
+		}
+
 		public ICssValue GetPresentationAttribute(string name)
 		{
 			return null;

@@ -5,8 +5,6 @@ namespace SVGDOM {
     using System.Windows.Forms;
 
     using SVGDOM;
-    using W3C.SVG;
-    using W3C.DOM;
     using DOM;
 
     /// <summary>
@@ -25,6 +23,42 @@ namespace SVGDOM {
             }
             set {
                 IsEmpty = value;
+            }
+        }
+
+        public string media {
+            get {
+                return GetAttribute("media");
+            }
+            set {
+                SetAttribute("media", value);
+            }
+        }
+
+        public string title {
+            get {
+                return GetAttribute("title");
+            }
+            set {
+                SetAttribute("title", value);
+            }
+        }
+
+        public string type {
+            get {
+                return GetAttribute("type");
+            }
+            set {
+                SetAttribute("type", value);
+            }
+        }
+
+        public string xmlspace {
+            get {
+                return GetAttribute("xml:space");
+            }
+            set {
+                SetAttribute("xml:space", value);
             }
         }
 

@@ -155,7 +155,7 @@ namespace SVGDOM
                     continue;
                 // Drops one leading comma left when functions are separated by ", ".
                 if (trimVal[0] == ',')
-                    trimVal = trimVal.Remove(0, 1);
+                    trimVal = trimVal.Remove(0, 1).TrimStart();
                 // The name must open the piece, since a match only counts at index 0; index then
                 // points just past the name.
                 int index = trimVal.IndexOf("translate");

@@ -2,9 +2,6 @@ using System;
 using System.Xml;
 using System.Drawing;
 using System.Drawing.Drawing2D;
-using SVGDOM.SVGAnimatedTypes;
-using SVGDOM.SVGTypes;
-using SVGDOM.Wintellect;
 
 namespace SVGDOM
 {

@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
-using SVGDOM.SVGAnimatedTypes;
 using SVGDOM.Extended;
 
 namespace SVGDOM

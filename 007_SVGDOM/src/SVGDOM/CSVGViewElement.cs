@@ -3,9 +3,6 @@ using System.Xml;
 using System.Windows.Forms.Design;
 using System.Collections.Specialized;
 using System.Windows.Forms;
-using SVGDOM.SVGAnimatedTypes;
-using SVGDOM.SVGTypes;
-using SVGDOM.Interfaces;
 
 namespace SVGDOM
 {

@@ -1,7 +1,5 @@
 using System;
 using System.Xml;
-using SVGDOM.SVGAnimatedTypes;
-using SVGDOM.SVGTypes;
 using System.IO;
 using System.Net;
 

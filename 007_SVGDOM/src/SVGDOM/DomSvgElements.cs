@@ -6,10 +6,8 @@ using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Xml;
 using SVGDOM.Extended;
-using SVGDOM.Filter;
 using SVGDOM.Internal;
 using DOM;
-using DOM.Extended;
 
 namespace SVGDOM
 {
@@ -352,7 +350,7 @@ namespace SVGDOM
 		}
 	}
 
-	internal class CSVGTextPositioningElement : CSVGVisibleShape, 
+	internal partial class CSVGTextPositioningElement : CSVGVisibleShape, 
 		ISvgTextPositioningElement, ISvgTextContentElement, SVGDOM.Extended.MouseEvents,
             SVGDOM.Internal.ICachedPath, SVGDOM.Internal.TextHelper
 	{

@@ -1,3 +1,5 @@
+using DOM;
+
 namespace SVGDOM
 {
 	/// <summary>
@@ -5,7 +7,7 @@ namespace SVGDOM
 	/// </summary>
 	public interface ISvgElement :
 		DOM.IElement,
-		DOM.IXmlElement
+		DOM.IXmlElement,INode,IXmlNode
 	{
 		string Id
 		{
@@ -32,5 +34,22 @@ namespace SVGDOM
 		{
 			get;
 		}
+		#region Properties
+		/// <summary>
+		/// Get/Set the ID.
+		/// </summary>
+		string id{get;set;}
+		/// <summary>
+		/// Get/Set the style string.
+		/// </summary>
+		string styleString{get;set;}
+		#endregion
+
+		#region Methods
+		/// <summary>
+		/// Scroll the element into view.
+		/// </summary>
+		void scrollIntoView();
+		#endregion
 	}
 }

@@ -1,9 +1,12 @@
+using DOM;
+using SVGDOM.Extended;
+
 namespace SVGDOM
 {
 	/// <summary>
 	/// SVGElementInstance
 	/// </summary>
-	public interface ISvgElementInstance
+	public interface ISvgElementInstance:IEventTarget,MouseEvents
 	{
 		/// <summary>
 		/// Instance tree mirroring elements referenced by a use element; all navigation here is

@@ -25,5 +25,25 @@ namespace SVGDOM
 			set;
 			get;
 		}
+		/// <summary>
+		/// Get/Set the bottom most coordinate.
+		/// Bottom = y + height
+		/// </summary>
+		float bottom{get;set;}
+		/// <summary>
+		/// Get/Set the left most coordinate
+		/// Left = x
+		/// </summary>
+		float left{get;set;}
+		/// <summary>
+		/// Get/Set the right most coordinate.
+		/// Right = x + width
+		/// </summary>
+		float right{get;set;}
+		/// <summary>
+		/// Get/Set the top most coordinate.
+		/// Top = y
+		/// </summary>
+		float top{get;set;}
 	}
 }

@@ -1,6 +1,5 @@
 namespace SVGDOM
 {	
-	using SVGDOM.Rendering;
 
 	/// <summary>
 	/// Draws a single element or a whole document into its Window.

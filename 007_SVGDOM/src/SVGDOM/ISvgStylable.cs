@@ -9,5 +9,15 @@ namespace SVGDOM
 
 		ISvgAnimatedString ClassName {get;}
 		ICssStyleDeclaration Style { get;}
+		#region Properties
+		/// <summary>
+		/// Get/Set the class.
+		/// </summary>
+		string className{get;set;}
+		/// <summary>
+		/// Get the style.
+		/// </summary>
+		ICssStyleDeclaration style{get;}
+		#endregion
 	}
 }

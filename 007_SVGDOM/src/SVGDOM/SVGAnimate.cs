@@ -7,10 +7,8 @@ using System.Linq;
 
 
 using System.Collections.Specialized;
-using Microsoft.JScript;
 using System.ComponentModel.Design;
 
-using Ext.Xml;
 using System.Xml;
 using DOM;
 

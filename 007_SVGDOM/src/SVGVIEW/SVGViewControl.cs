@@ -60,6 +60,7 @@ namespace SVGVIEW
       //
       private System.Windows.Forms.Timer timer;
       internal bool _bIsLicensed;
+      private string _license = "";
       /// <summary>
       /// Off-screen buffer the animation thread paints into. It is replaced on every thread start,
       /// and access is guarded by mutexPaint.
@@ -2234,6 +2235,19 @@ namespace SVGVIEW
             {
                _SVGDoc.proxyUserName = _proxyUserName;
             }
+			}
+		}
+
+		/// <summary>
+		/// Kept as SVGServerSide keeps it: only a value holding the key text is stored.
+		/// </summary>
+		public string License
+		{
+			get { return _license; }
+			set
+			{
+				if(value.IndexOf("YOUR-LICENSE-KEY") != -1)
+					_license = value;
 			}
 		}
 

@@ -1,0 +1,9 @@
+namespace DOM
+{
+    /// <summary>
+    /// Comment node; its text is held as character data.
+    /// </summary>
+    public interface IComment : CharacterData
+    {
+    }
+}

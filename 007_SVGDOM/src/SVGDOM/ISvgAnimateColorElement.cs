@@ -1,0 +1,9 @@
+namespace SVGDOM
+{
+	/// <summary>
+	/// The animateColor element: animates a colour value.
+	/// </summary>
+	public interface ISvgAnimateColorElement : ISvgAnimationElement
+	{
+	}
+}
