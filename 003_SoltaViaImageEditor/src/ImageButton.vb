@@ -1532,6 +1532,33 @@ End Function
 
         End Sub
 
+        ''' <summary>
+        ''' Fresh options for one layout pass, read from the owner's current properties. The button
+        ''' has no check mark, so the check takes no room.
+        ''' </summary>
+        Friend Function CommonLayoutOptions() As ImageButtonLayoutOptions
+            Dim layout As New ImageButtonLayoutOptions(_owner)
+            layout.client = LayoutUtils.DeflateRect(_owner.ClientRectangle, _owner.Padding)
+            layout.padding = _owner.Padding
+            layout.borderSize = 1
+            layout.paddingSize = 1
+            layout.growBorderBy1PxWhenDefault = True
+            layout.isDefault = _owner.IsDefault
+            layout.maxFocus = True
+            layout.font = _owner.Font
+            layout.text = _owner.Text
+            layout.imageSize = If(_owner.Image Is Nothing, Size.Empty, _owner.Image.Size)
+            layout.imageAlign = _owner.ImageAlign
+            layout.textAlign = _owner.TextAlign
+            layout.textImageRelation = _owner.TextImageRelation
+            layout.layoutRTL = _owner.RightToLeft = RightToLeft.Yes
+            layout.useCompatibleTextRendering = _owner.UseCompatibleTextRendering
+            layout.shadowedText = Not _owner.Enabled
+            layout.StringFormat = _owner.CreateStringFormat()
+            layout.gdiTextFormatFlags = _owner.CreateTextFormatFlags()
+            Return layout
+        End Function
+
         Private Function GetLayoutData() As LayoutData
             _currentLayoutOptions = CommonLayoutOptions()
             Return _currentLayoutOptions.GetLayout()
@@ -1901,6 +1928,41 @@ End Function
 
             Return layout
         End Function
+
+        ''' <summary>
+        ''' The field is the face inside paddingSize. A check mark, when there is one, takes a strip
+        ''' one pixel wider than itself off the side of the field that checkAlign names, and is aligned
+        ''' within that strip.
+        ''' </summary>
+        Friend Sub CalcCheckmarkRectangle(ByVal layout As LayoutData)
+            Dim checkSizeFull As Integer = FullCheckSize
+            Dim align As ContentAlignment = RtlTranslateContent(checkAlign)
+            layout.field = Rectangle.Inflate(layout.face, -paddingSize, -paddingSize)
+            layout.checkBounds = New Rectangle(layout.field.Location, New Size(checkSizeFull, checkSizeFull))
+            If checkSizeFull = 0 Then Exit Sub
+
+            Dim strip As Integer = checkSizeFull + 1
+            Dim field As Rectangle = layout.field
+            If LayoutUtils.IsHorizontalAlignment(align) Then
+                ' Beside the field, unless the check is centred above or below it.
+                If (align And ControlPaintHelper.AnyRightAlign) <> 0 Then
+                    layout.checkArea = New Rectangle(field.Right - strip, field.Y, strip, field.Height)
+                    layout.field.Width -= strip
+                Else
+                    layout.checkArea = New Rectangle(field.X, field.Y, strip, field.Height)
+                    layout.field.X += strip
+                    layout.field.Width -= strip
+                End If
+            ElseIf (align And ControlPaintHelper.AnyBottomAlign) <> 0 Then
+                layout.checkArea = New Rectangle(field.X, field.Bottom - strip, field.Width, strip)
+                layout.field.Height -= strip
+            Else
+                layout.checkArea = New Rectangle(field.X, field.Y, field.Width, strip)
+                layout.field.Y += strip
+                layout.field.Height -= strip
+            End If
+            layout.checkBounds = LayoutUtils.Align(New Size(checkSize, checkSize), layout.checkArea, align)
+        End Sub
 
         ' out: textBounds imageBounds in: clientSize, padding, checkSize, imageSize,
         ' etc.

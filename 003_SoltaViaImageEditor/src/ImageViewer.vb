@@ -159,6 +159,50 @@ Partial Public Class ImageViewer
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Outside red-eye mode a left press on a handle starts resizing the frame and a press inside it
+    ''' starts moving it; the point and the frame are kept for MouseMove to measure from. In red-eye
+    ''' mode the press goes to the current designer first; when that does not take it, the rectangle
+    ''' under the mouse is edited, or else a new one is drawn.
+    ''' </summary>
+    Private Sub ImageViewer_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Try
+            m_bMouseDown = True
+
+            Select Case EditMode
+                Case EditModeType.None
+                    If e.Button <> MouseButtons.Left Then Exit Sub
+                    Dim ht As HitTestInfo = Me.HitTest(e.X, e.Y)
+                    Select Case ht.Type
+                        Case HitTestType.Handle
+                            m_CaptureMode = CaptureMode.Resize
+                            m_CaptureHandle = ht.Handle
+                        Case HitTestType.Region
+                            m_CaptureMode = CaptureMode.Move
+                        Case Else
+                            Exit Sub
+                    End Select
+                    m_CapturePoint = e.Location
+                    m_CaptureRegion = Me.ClipRegionScaled
+                    Me.Capture = True
+                    Me.Invalidate()
+                Case EditModeType.RemoveRedEyes
+                    If m_Container Is Nothing Then Exit Sub
+                    If m_Designer IsNot Nothing AndAlso m_Designer.MouseDown(e) Then Exit Sub
+
+                    Dim obj As Leadtools.Annotations.AnnObject = Me.AnnHitTest(e.X, e.Y)
+                    If obj IsNot Nothing Then
+                        StartEdit(obj)
+                    Else
+                        DoObject()
+                    End If
+                    m_Designer.MouseDown(e)
+            End Select
+
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Private Sub ImageViewer_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
         Try
             Select Case EditMode
@@ -712,6 +756,29 @@ Partial Public Class ImageViewer
                     Dim pt As Point = Me.PointToClient(System.Windows.Forms.Cursor.Position)
                 End If
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' The red-eye tool: a red rectangle as the template of every mark, the draw designer that
+    ''' copies it on a drag and the edit designer that moves and resizes a mark.
+    ''' </summary>
+    Private Sub InitAnnotations()
+        SelectedPen = New Leadtools.Annotations.AnnPen(Color.Red, 2)
+        SelectedBrush = New Leadtools.Annotations.AnnBrush(Color.FromArgb(48, Color.Red))
+        m_HitTestBuffer = 2
+        m_ControlPointsHitTestBuffer = 2
+        m_ControlPoint = New Leadtools.Annotations.AnnRectangleControlPoint()
+
+        Dim template As New Leadtools.Annotations.AnnRectangleObject()
+        template.Pen = SelectedPen
+        template.Brush = SelectedBrush
+
+        Dim drawDesigner As New Leadtools.Annotations.AnnDrawDesigner()
+        AddHandler drawDesigner.Draw, AddressOf DrawDesigner_Draw
+        Dim editDesigner As New AnnRectangleEditDesignerEx()
+        AddHandler editDesigner.Edit, AddressOf EditDesigner_Edit
+
+        m_RedEyesTool = New ToolItem(template, drawDesigner, editDesigner)
     End Sub
 
     Private Sub EditDesigner_Edit(ByVal sender As Object, ByVal e As Leadtools.Annotations.AnnEditDesignerEventArgs)
