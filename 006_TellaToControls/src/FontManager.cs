@@ -342,7 +342,8 @@ namespace TellaTo.Controls
                     PanoseFontFamilyTypes panoseFontFamilyType =
                                                     win32Helper.GetPanoseFontFamilyType(tempFont);
                     fontItem.TextMetrics.PanoseFamilyType = panoseFontFamilyType;
-                    installedFontItems.Add(fontItem);
+                    int index = installedFontItems.BinarySearch(fontItem, new FontItemComparer<FontItem>());
+                    if (index < 0) installedFontItems.Insert(~index, fontItem);
                 }
             }
         }

@@ -12,10 +12,15 @@ namespace TellaTo.Controls
         {
             this.graphics = graphics;
             this.hdc = graphics.GetHdc();
+            // The finalizer releases the HDC, then disposes the Graphics: its own finalizer fails
+            // while the HDC is taken.
+            GC.SuppressFinalize(graphics);
         }
 
         ~Win32Helper()
         {
+            graphics.ReleaseHdc(hdc);
+            graphics.Dispose();
         }
 
         public PanoseFontFamilyTypes GetPanoseFontFamilyType(System.Drawing.Font font)
