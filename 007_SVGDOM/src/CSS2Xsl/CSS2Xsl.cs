@@ -248,17 +248,17 @@ namespace CSS2Xsl
 
         /// <summary>
         /// Reduces a selector to a shape string. Each run of name characters becomes one letter,
-        /// taken in order starting from the letter after 'E'. The characters ". # &gt; + = ' | [ ]"
+        /// taken in order starting from 'E'. The characters ". # &gt; + = ' | [ ]"
         /// and space are kept, '*' is dropped, and everything from ':' onward is copied verbatim.
-        /// Worked examples: "rect" gives "F", "g &gt; rect" gives "F &gt; G", ".a[x='1']" gives
-        /// ".F[G='H']", and "*:first-child" gives ":first-child".
+        /// Worked examples: "rect" gives "E", "g &gt; rect" gives "E &gt; F", ".a[x='1']" gives
+        /// ".E[F='G']", and "*:first-child" gives ":first-child".
         /// </summary>
         private string TranslateToPattern(string target)
         {
             string output = "";
             bool isLetter = false;
             bool isPsuedoClassOrElement = false;
-            char newChar = 'E';
+            char newChar = 'D';
 
             for (int i = 0; i < target.Length; i++)
                 {

@@ -662,7 +662,7 @@ namespace SVGVIEW
                      if (_SVGDoc.dirtyElementList.Count == 0 && !IsInternetExplorer)
                      {
                         // wait until something changes before painting again
-                        while (!_bDraggingMouse && _SVGDoc.dirtyElementList.Count == 0)
+                        while (_bAnimating && !_bDraggingMouse && _SVGDoc.dirtyElementList.Count == 0)
                         {
                            // Releases the lock while sleeping, so NodeAt and mouse-driven changes
                            // can proceed.
@@ -1694,8 +1694,8 @@ namespace SVGVIEW
       }
 
       /// <summary>
-      /// Clears the loop flag, then aborts the thread. Suspend followed by Resume before Abort
-      /// gives a thread parked in Suspend a state that Abort can handle.
+      /// Clears the loop flag and lets the thread end; one that does not end within 2 seconds is
+      /// aborted. A thread parked in Suspend is resumed first.
       /// </summary>
       public virtual void StopAnimation()
       {
@@ -1704,9 +1704,10 @@ namespace SVGVIEW
          {
             try
             {
-               AnimateThread1.Suspend();
-               AnimateThread1.Resume();
-               AnimateThread1.Abort();
+               if ((AnimateThread1.ThreadState & System.Threading.ThreadState.Suspended) != 0)
+                  AnimateThread1.Resume();
+               if (!AnimateThread1.Join(2000))
+                  AnimateThread1.Abort();
                AnimateThread1 = null;
             }
             catch (System.Exception e)
