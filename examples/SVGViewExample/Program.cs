@@ -1,6 +1,7 @@
 // SVGViewExample: shows an SVG file in an SVGViewControl, or renders it to a PNG.
 //   SVGViewExample file.svg           shows the file in a window
 //   SVGViewExample file.svg out.png   renders it with SVGServerSide and prints its size
+//   SVGViewExample http://host/x.svg  shows a URL; SVGViewExample - shows the SVG text read from stdin
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
@@ -18,7 +19,7 @@ static class Program
             Console.Error.WriteLine("usage: SVGViewExample file.svg [out.png]");
             return 1;
         }
-        string file = Path.GetFullPath(args[0]);
+        string file = args[0] == "-" || args[0].Contains("://") ? args[0] : Path.GetFullPath(args[0]);
         if (args.Length > 1)
         {
             SizeF size = SVGInfo.GetInfo(file).Size;
@@ -32,7 +33,8 @@ static class Program
         Form form = new Form { Text = args[0], ClientSize = new Size(640, 480) };
         SVGViewControl view = new SVGViewControl { Dock = DockStyle.Fill };
         form.Controls.Add(view);
-        form.Shown += delegate { view.src = file; };
+        string text = file == "-" ? Console.In.ReadToEnd() : null;
+        form.Shown += delegate { if (text != null) view.srcXML = text; else view.src = file; };
         Application.Run(form);
         return 0;
     }

@@ -153,15 +153,17 @@ public class LoadTests
     public void XslTransformIsAppliedBeforeShowing()
     {
         string xsl = Temp("paint.xsl", "<xsl:stylesheet version='1.0' xmlns:xsl='http://www.w3.org/1999/XSL/Transform'>" +
+            "<xsl:template match='/*'><xsl:copy><xsl:copy-of select='@*'/><g transform='translate(50,0)' xmlns='http://www.w3.org/2000/svg'><xsl:apply-templates/></g></xsl:copy></xsl:template>" +
             "<xsl:template match='@fill'><xsl:attribute name='fill'>red</xsl:attribute></xsl:template>" +
             "<xsl:template match='@*|node()'><xsl:copy><xsl:apply-templates select='@*|node()'/></xsl:copy></xsl:template>" +
             "</xsl:stylesheet>");
-        string file = Temp("xsl.svg", Red.Replace("'red'", "'blue'"));
+        string file = Temp("xsl.svg", Head + "<rect x='0' y='0' width='50' height='100' fill='blue'/></svg>");
         OnView(view =>
         {
             view.XslTransform = xsl;
             view.src = file;
-            AssertRed(view);
+            AssertRed(view, 75, 50);
+            Assert.Equal(Color.White.ToArgb(), Pixel(view, 25, 50).ToArgb());
         });
     }
 
@@ -252,5 +254,108 @@ public class LoadTests
     {
         string file = Temp("size.svg", "<svg xmlns='http://www.w3.org/2000/svg' width='120' height='80'/>");
         Assert.Equal(new SizeF(120, 80), SVGInfo.GetInfo(file).Size);
+    }
+
+    [Fact]
+    public void MissingFileOrBadTextLeavesNoDocumentAndSaysWhy()
+    {
+        string missing = Path.Combine(Path.GetTempPath(), "svgload_missing.svg");
+        bool changed = false;
+        OnView(view =>
+        {
+            view.SRCChanged += url => changed = true;
+            view.src = missing;
+            Assert.Null(view.Document);
+            Assert.Contains("svgload_missing.svg", view.GetLastError());
+            view.srcXML = "<svg xmlns='http://www.w3.org/2000/svg'><rect></svg>";
+            Assert.Null(view.Document);
+            Assert.DoesNotContain("svgload_missing.svg", view.GetLastError());
+        });
+        Assert.False(changed);
+    }
+
+    [Fact]
+    public void UrlNotFoundIsReported()
+    {
+        int port = new Random().Next(40000, 60000);
+        using (HttpListener listener = new HttpListener())
+        {
+            listener.Prefixes.Add("http://127.0.0.1:" + port + "/");
+            listener.Start();
+            listener.BeginGetContext(ar =>
+            {
+                HttpListenerContext context = listener.EndGetContext(ar);
+                context.Response.StatusCode = 404;
+                context.Response.Close();
+            }, null);
+            OnView(view =>
+            {
+                view.src = "http://127.0.0.1:" + port + "/none.svg";
+                Assert.Null(view.Document);
+                Assert.Contains("404", view.GetLastError());
+            });
+        }
+    }
+
+    [Fact]
+    public void IdAfterTheFileNameZoomsToThatElement()
+    {
+        string file = Temp("part.svg", Head + "<rect x='0' y='0' width='50' height='100' fill='blue'/>" +
+            "<rect id='part' x='50' y='50' width='50' height='50' fill='red'/></svg>");
+        OnView(view =>
+        {
+            view.src = file + "#part";
+            AssertRed(view, 10, 10);
+        });
+    }
+
+    [Fact]
+    public void UndeclaredXlinkPrefixIsDeclaredForTheLoad()
+    {
+        string file = Temp("xlink.svg", "<svg xmlns='http://www.w3.org/2000/svg' width='100' height='100'>" +
+            "<a xlink:href='#x'><rect x='0' y='0' width='100' height='100' fill='red'/></a></svg>");
+        OnView(view =>
+        {
+            view.src = file;
+            AssertRed(view);
+        });
+    }
+
+    [Fact]
+    public void LinkToAnUnknownIdLeavesTheView()
+    {
+        string file = Temp("unknown.svg", Head + "<a xlink:href='#nothing'><rect x='0' y='0' width='100' height='100' fill='red'/></a></svg>");
+        OnView(view =>
+        {
+            view.src = file;
+            view.ClickAt(50, 50);
+            Assert.Equal(file, view.src);
+            AssertRed(view, 5, 5);
+            AssertRed(view, 95, 95);
+        });
+    }
+
+    [Theory]
+    [InlineData("width='300' height='200' viewBox='0 0 30 20'", 30, 20)]
+    [InlineData("width='50'", 50, 50)]
+    [InlineData("height='40'", 40, 40)]
+    public void SizeRules(string attributes, float width, float height)
+    {
+        string file = Temp("rules.svg", "<svg xmlns='http://www.w3.org/2000/svg' " + attributes + "/>");
+        Assert.Equal(new SizeF(width, height), SVGInfo.GetInfo(file).Size);
+    }
+
+    [Fact]
+    public void StyleKeepsTheSize()
+    {
+        string file = Temp("styled.svg", "<svg xmlns='http://www.w3.org/2000/svg' width='200' height='150'><style type='text/css'>rect { fill: red }</style></svg>");
+        Assert.Equal(new SizeF(200, 150), SVGInfo.GetInfo(file).Size);
+    }
+
+    [Fact]
+    public void InfoOfAMissingOrBrokenFileThrows()
+    {
+        Assert.Contains("does not exist", Assert.Throws<Exception>(() => SVGInfo.GetInfo(Path.Combine(Path.GetTempPath(), "svgload_none.svg"))).Message);
+        Assert.Contains("Invalid svg", Assert.Throws<Exception>(() => SVGInfo.GetInfo(Temp("broken.svg", "<svg"))).Message);
     }
 }

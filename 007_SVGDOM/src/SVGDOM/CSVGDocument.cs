@@ -283,7 +283,7 @@ namespace SVGDOM
 
 					response  = webRequest.GetResponse();
 					stream = response.GetResponseStream();
-					Load(stream);
+					base.Load(stream);
 					stream.Close();
 					response.Close();
 				}
@@ -359,7 +359,7 @@ namespace SVGDOM
 				mems.Seek(0, SeekOrigin.Begin);
 				try
 				{
-					Load(mems);
+					base.Load(mems);
 				}
 				catch (Exception ex)
 				{
