@@ -662,7 +662,7 @@ namespace SVGVIEW
                      if (_SVGDoc.dirtyElementList.Count == 0 && !IsInternetExplorer)
                      {
                         // wait until something changes before painting again
-                        while (!_bDraggingMouse && _SVGDoc.dirtyElementList.Count == 0)
+                        while (_bAnimating && !_bDraggingMouse && _SVGDoc.dirtyElementList.Count == 0)
                         {
                            // Releases the lock while sleeping, so NodeAt and mouse-driven changes
                            // can proceed.
@@ -715,7 +715,7 @@ namespace SVGVIEW
                   _lastDragBox.Inflate(-1,-1);
                }
             }
-            else
+            else if (_bAnimating)
             {
                try
                {
@@ -1694,8 +1694,9 @@ namespace SVGVIEW
       }
 
       /// <summary>
-      /// Clears the loop flag, then aborts the thread. Suspend followed by Resume before Abort
-      /// gives a thread parked in Suspend a state that Abort can handle.
+      /// Clears the loop flag and lets the thread finish its frame; only a thread that does not
+      /// stop within a second is aborted. Suspend followed by Resume before Abort gives a thread
+      /// parked in Suspend a state that Abort can handle.
       /// </summary>
       public virtual void StopAnimation()
       {
@@ -1704,9 +1705,12 @@ namespace SVGVIEW
          {
             try
             {
-               AnimateThread1.Suspend();
-               AnimateThread1.Resume();
-               AnimateThread1.Abort();
+               if (!AnimateThread1.Join(1000))
+               {
+                  AnimateThread1.Suspend();
+                  AnimateThread1.Resume();
+                  AnimateThread1.Abort();
+               }
                AnimateThread1 = null;
             }
             catch (System.Exception e)
