@@ -137,9 +137,7 @@ namespace SVGDOM {
             _param.ReferencedAssemblies.Add("System.Windows.Forms.dll");
             _param.ReferencedAssemblies.Add("System.Data.dll");
             _param.ReferencedAssemblies.Add("System.Xml.dll");
-            string returnpath = System.IO.Path.GetDirectoryName(Application.ExecutablePath);
-            if (!returnpath.EndsWith("\\"))  returnpath += "\\";
-            returnpath += "svgviewplus.dll";
+            string returnpath = typeof(CSVGSVGElement).Assembly.Location;
             _param.ReferencedAssemblies.Add(returnpath);
             CompilerResults _result = _scriptCompiler.CompileAssemblyFromSource(_param, Source);
             _param = null;

@@ -284,11 +284,7 @@ namespace SVGDOM {
         private void PrepareScript(String data) {
             if (((CSVGDocument)(this.OwnerDocument)).SecurityLevel == 0) {
                 ProtectFromEvilCode();
-                String svgLibPath = Path.GetDirectoryName(Application.ExecutablePath);
-                if (!svgLibPath.EndsWith("\\")) {
-                    svgLibPath += "\\";
-                }
-                svgLibPath += "svgviewplus.dll";
+                String svgLibPath = typeof(CSVGScriptElement).Assembly.Location;
                 ScriptSource = ScriptSource + data;
 
                 if (ScriptSource.Length > 2000) {
