@@ -166,14 +166,14 @@ namespace SVGDOM
 			httpReq.ContentType = "text/xml";
 			httpReq.Headers.Add("SOAPAction: " + sSoapAction);
 
-			StreamWriter sw = new StreamWriter(httpReq.GetRequestStream());
-			sw.Write(sSoapEnv);
-			sw.Close();
-			
 			WebResponse wRes = null;
 
 			try     
 			{
+				StreamWriter sw = new StreamWriter(httpReq.GetRequestStream());
+				sw.Write(sSoapEnv);
+				sw.Close();
+			
 				wRes = httpReq.GetResponse();
 				strResults = new StreamReader(wRes.GetResponseStream()).ReadToEnd();
 				wRes.Close();
