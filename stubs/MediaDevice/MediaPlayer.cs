@@ -14,7 +14,11 @@ namespace MediaDevice
                 throw new FileNotFoundException("Media file not found.", fileName);
             FileName = fileName;
             Window = window;
+            Last = this;
         }
+
+        // The player opened last on this device.
+        public static MediaPlayer Last { get; private set; }
 
         public string FileName { get; private set; }
         public Control Window { get; private set; }
