@@ -32,6 +32,7 @@ static class Program
         Form form = new Form { Text = args[0], ClientSize = new Size(640, 480) };
         SVGViewControl view = new SVGViewControl { Dock = DockStyle.Fill };
         form.Controls.Add(view);
+        view.SetData += ob => Console.WriteLine("SetData: " + ob);
         form.Shown += delegate { view.src = file; };
         Application.Run(form);
         return 0;
