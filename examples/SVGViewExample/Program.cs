@@ -33,6 +33,7 @@ static class Program
         Form form = new Form { Text = args[0], ClientSize = new Size(640, 480) };
         SVGViewControl view = new SVGViewControl { Dock = DockStyle.Fill };
         form.Controls.Add(view);
+        view.SetData += ob => Console.WriteLine("SetData: " + ob);
         string text = file == "-" ? Console.In.ReadToEnd() : null;
         form.Shown += delegate { if (text != null) view.srcXML = text; else view.src = file; };
         Application.Run(form);

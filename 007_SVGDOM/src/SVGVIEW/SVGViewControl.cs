@@ -715,7 +715,7 @@ namespace SVGVIEW
                   _lastDragBox.Inflate(-1,-1);
                }
             }
-            else
+            else if (_bAnimating)
             {
                try
                {
