@@ -8,6 +8,9 @@ using System.Windows.Forms;
 using Microsoft.CSharp;
 using SVGVIEW;
 
+// The viewer tests show forms and close the message boxes they find: one test runs at a time.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 // Shows documents in an SVGViewControl docked in a form, as the example host does, on the test's thread.
 // Message boxes the control opens are closed at once; their caption and text are kept in Dialogs.
 sealed class ViewerRun : IDisposable
