@@ -658,7 +658,8 @@ namespace SVGDOM
 
 
 		}
-		internal ArrayList dirtyElementList = new ArrayList();
+		// Marked from the UI thread and the animation thread alike.
+		internal ArrayList dirtyElementList = ArrayList.Synchronized(new ArrayList());
 
 		private void SVGNodeInserted(object src, XmlNodeChangedEventArgs args)
 		{	

@@ -188,7 +188,7 @@ namespace SVGVIEW
 
 		public void AnimateResume()
 		{
-         if (AnimateThread1 != null && (AnimateThread1.ThreadState != System.Threading.ThreadState.Running))
+         if (AnimateThread1 != null && (AnimateThread1.ThreadState & (System.Threading.ThreadState.Suspended | System.Threading.ThreadState.SuspendRequested)) != 0)
          {
             AnimateThread1.Resume();
          }
@@ -1694,8 +1694,9 @@ namespace SVGVIEW
       }
 
       /// <summary>
-      /// Clears the loop flag, then aborts the thread. Suspend followed by Resume before Abort
-      /// gives a thread parked in Suspend a state that Abort can handle.
+      /// Clears the loop flag and wakes the thread, resuming it if it is suspended, so that it
+      /// leaves its loop; it is aborted only if it has not ended within a second (Mono can crash
+      /// aborting a thread inside drawing, or suspending a running one).
       /// </summary>
       public virtual void StopAnimation()
       {
@@ -1704,9 +1705,10 @@ namespace SVGVIEW
          {
             try
             {
-               AnimateThread1.Suspend();
-               AnimateThread1.Resume();
-               AnimateThread1.Abort();
+               AnimateResume();
+               SetDocumentAsDirty();
+               if (!AnimateThread1.Join(1000))
+                  AnimateThread1.Abort();
                AnimateThread1 = null;
             }
             catch (System.Exception e)
