@@ -49,6 +49,8 @@ namespace SVGDOM
 			_xslTransformPath = xslTransformPath;
 			this.NodeInserted += new XmlNodeChangedEventHandler(SVGNodeInserted);
 			this.NodeChanged += new XmlNodeChangedEventHandler(SVGNodeChanged);
+			// A removal marks the drawing dirty as a change does, so it is repainted.
+			this.NodeRemoved += new XmlNodeChangedEventHandler(SVGNodeChanged);
 		}
 		public void Dispose()
 		{

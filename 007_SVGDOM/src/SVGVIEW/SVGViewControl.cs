@@ -1751,7 +1751,7 @@ namespace SVGVIEW
 		public PointF SVGToClient(float X, float Y)
 		{
 			//Convert SVG coordinates to client
-         SVGDOM.ISvgSvgElement element = this._SVGDoc.rootElement;
+         SVGDOM.ISvgSvgElement element = this._SVGRootElement;
 			float X1 = 0;
 			float Y1 = 0;
 
