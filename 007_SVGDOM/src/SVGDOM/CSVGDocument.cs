@@ -49,6 +49,8 @@ namespace SVGDOM
 			_xslTransformPath = xslTransformPath;
 			this.NodeInserted += new XmlNodeChangedEventHandler(SVGNodeInserted);
 			this.NodeChanged += new XmlNodeChangedEventHandler(SVGNodeChanged);
+			// A removal marks the drawing dirty as a change does, so it is repainted.
+			this.NodeRemoved += new XmlNodeChangedEventHandler(SVGNodeChanged);
 		}
 		public void Dispose()
 		{
@@ -658,7 +660,8 @@ namespace SVGDOM
 
 
 		}
-		internal ArrayList dirtyElementList = new ArrayList();
+		// Marked from the UI thread and the animation thread alike.
+		internal ArrayList dirtyElementList = ArrayList.Synchronized(new ArrayList());
 
 		private void SVGNodeInserted(object src, XmlNodeChangedEventArgs args)
 		{	

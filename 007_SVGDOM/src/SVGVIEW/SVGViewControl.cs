@@ -188,7 +188,7 @@ namespace SVGVIEW
 
 		public void AnimateResume()
 		{
-         if (AnimateThread1 != null && (AnimateThread1.ThreadState != System.Threading.ThreadState.Running))
+         if (AnimateThread1 != null && (AnimateThread1.ThreadState & (System.Threading.ThreadState.Suspended | System.Threading.ThreadState.SuspendRequested)) != 0)
          {
             AnimateThread1.Resume();
          }
@@ -1694,8 +1694,9 @@ namespace SVGVIEW
       }
 
       /// <summary>
-      /// Clears the loop flag and lets the thread end; one that does not end within 2 seconds is
-      /// aborted. A thread parked in Suspend is resumed first.
+      /// Clears the loop flag and wakes the thread, resuming it if it is suspended, so that it
+      /// leaves its loop; it is aborted only if it has not ended within a second (Mono can crash
+      /// aborting a thread inside drawing, or suspending a running one).
       /// </summary>
       public virtual void StopAnimation()
       {
@@ -1704,9 +1705,9 @@ namespace SVGVIEW
          {
             try
             {
-               if ((AnimateThread1.ThreadState & System.Threading.ThreadState.Suspended) != 0)
-                  AnimateThread1.Resume();
-               if (!AnimateThread1.Join(2000))
+               AnimateResume();
+               SetDocumentAsDirty();
+               if (!AnimateThread1.Join(1000))
                   AnimateThread1.Abort();
                AnimateThread1 = null;
             }
@@ -1750,7 +1751,7 @@ namespace SVGVIEW
 		public PointF SVGToClient(float X, float Y)
 		{
 			//Convert SVG coordinates to client
-         SVGDOM.ISvgSvgElement element = this._SVGDoc.rootElement;
+         SVGDOM.ISvgSvgElement element = this._SVGRootElement;
 			float X1 = 0;
 			float Y1 = 0;
 
