@@ -823,8 +823,15 @@ namespace SVGDOM
 			//Save file with .exe extension
 			File.Delete(exePath);
 			File.Move(cr.CompiledAssembly.Location, exePath);
-			string svgLibPath = Path.GetDirectoryName(exePath) + "\\SVGViewPlus.dll";
+			// Scripts in the exported program compile against "svgviewplus.dll" beside it.
+			string svgLibPath = Path.GetDirectoryName(exePath) + "\\svgviewplus.dll";
 			File.Copy(currAssembly.Location, svgLibPath, true);
+			// The library needs the assemblies it references beside it too, from the folder it was
+			// loaded from rather than a shadow copy.
+			string libDir = Path.GetDirectoryName(new Uri(currAssembly.CodeBase).LocalPath);
+			foreach (AssemblyName reference in currAssembly.GetReferencedAssemblies())
+				if (File.Exists(Path.Combine(libDir, reference.Name + ".dll")))
+					File.Copy(Path.Combine(libDir, reference.Name + ".dll"), Path.Combine(Path.GetDirectoryName(exePath), reference.Name + ".dll"), true);
 			MessageBox.Show(exePath + " has been created. \n\nIt links with the following components:\n" + svgLibPath, "Velvoto SVGViewPlus");
 			return true;			
 		}
