@@ -54,15 +54,21 @@ public class ExportTests
         Directory.Delete(dir, true);
     }
 
-    // Closes whatever dialog the call opens (the export reports with a message box) and returns its text.
-    internal static string Dismissing(Action act)
+    // Answers the dialog the call opens (the export reports with a message box) and returns its title.
+    internal static string Answering(DialogResult answer, Action act)
     {
         string text = null;
         Timer timer = new Timer { Interval = 200 };
         timer.Tick += delegate
         {
             foreach (Form dialog in Application.OpenForms)
-                if (dialog.Modal) { text = dialog.Text; dialog.Close(); break; }
+                if (dialog.Modal)
+                {
+                    text = dialog.Text;
+                    IButtonControl button = answer == DialogResult.OK ? dialog.AcceptButton : dialog.CancelButton;
+                    if (button != null) button.PerformClick(); else dialog.Close();
+                    break;
+                }
         };
         timer.Start();
         try { act(); } finally { timer.Dispose(); }
@@ -75,7 +81,7 @@ public class ExportTests
         string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
         Directory.CreateDirectory(dir);
         string exe = Path.Combine(dir, "drawing.exe");
-        WithView(Drawing.Replace("red", "#12ab34"), view => Assert.NotNull(Dismissing(() => view.SaveAs(exe))));
+        WithView(Drawing.Replace("red", "#12ab34"), view => Assert.NotNull(Answering(DialogResult.OK, () => view.SaveAs(exe))));
         Assert.True(File.Exists(Path.Combine(dir, "svgviewplus.dll")));
         ProcessStartInfo start = new ProcessStartInfo("mono", "\"" + exe + "\"") { UseShellExecute = false, WorkingDirectory = dir };
         using (Process program = Process.Start(start))

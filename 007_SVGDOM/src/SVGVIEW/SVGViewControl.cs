@@ -328,7 +328,7 @@ namespace SVGVIEW
 						NodeList = _pageSet.GetElementsByTagName("page");
 						PageCount = NodeList.Count;
 
-						_page = 0;
+						Page = 0;
 					}
 				}
 			}
@@ -1244,9 +1244,7 @@ namespace SVGVIEW
 
 
       /// <summary>
-      /// Prints without a dialog. Note that the page range and margins are set on a separate
-      /// PrinterSettings object, not on printDocument, so the printDocument values are used for the
-      /// range.
+      /// Prints without a dialog, each page as a separate job.
       /// </summary>
       public void PrintHeadless()
       {
@@ -1255,6 +1253,7 @@ namespace SVGVIEW
 
          // set up a print document and send messages to this control
          PrintDocument printDocument = new PrintDocument();
+         printDocument.PrinterSettings = printerSettings;
          printDocument.PrintPage += new PrintPageEventHandler(this.PrintPage);
 
          int currentPage = this.Page;
@@ -1289,9 +1288,8 @@ namespace SVGVIEW
          {
             fromPage = 0;
          }
-         // Adding 1 here makes the loop include one index past ToPage-1. Example: with FromPage 1
-         // and ToPage 1, the indexes are 0 and 1.
-         int toPage = printDocument.PrinterSettings.ToPage + 1;
+         // ToPage is an exclusive bound, as in Print. Example: pages 1 to 2 become indexes 0 and 1.
+         int toPage = printDocument.PrinterSettings.ToPage;
          if (toPage < fromPage)
          {
             return;
