@@ -11,7 +11,7 @@ public class ExportTests
 {
     const string Drawing = "<svg xmlns=\"http://www.w3.org/2000/svg\" width=\"100\" height=\"100\"><rect x='20' y='20' width='40' height='40' fill='red'/></svg>";
 
-    // Shows the drawing in a control of the given size, as the example host does, and hands the control on.
+    // Shows the drawing in a 100 x 100 window, as the example host does, and hands the control on.
     internal static void WithView(string svg, Action<SVGViewControl> act)
     {
         string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".svg");
