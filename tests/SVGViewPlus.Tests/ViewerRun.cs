@@ -28,7 +28,7 @@ sealed class ViewerRun : IDisposable
         closer.Tick += delegate
         {
             foreach (Form open in Application.OpenForms)
-                if (open != form)
+                if (open != form && !open.InvokeRequired) // not a form that another test's thread left
                 {
                     FieldInfo text = open.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
                     Dialogs.Add(open.Text + ": " + (text != null ? text.GetValue(open) : ""));
