@@ -23,7 +23,7 @@ Module Program
 
         ' The frame keeps the image's own proportions until the user frames it otherwise.
         Dim attributes As New ImageAttributes()
-        attributes.FrameAttributes.DefaultClipRegion = New Rectangle(0, 0, source.Width, source.Height)
+        attributes.FrameAttributes.DefaultClipRegion = New Rectangle(Point.Empty, source.ImageSize)
 
         Using launcher As New Launcher()
             launcher.SourceImage = source
@@ -35,7 +35,7 @@ Module Program
             End If
 
             launcher.ResultImage.Bitmap.Save(output, Imaging.ImageFormat.Png)
-            Console.WriteLine("Saved " & output & " (" & launcher.ResultImage.Width & "x" & launcher.ResultImage.Height & ")")
+            Console.WriteLine("Saved " & output & " (" & launcher.ResultImage.ImageSize.Width & "x" & launcher.ResultImage.ImageSize.Height & ")")
             PrintAttributes(launcher.ImageAttributes)
         End Using
         Return 0

@@ -47,7 +47,7 @@ namespace Leadtools
          get { return _bitmap.Width; }
       }
 
-      public int Height
+      internal int Height
       {
          get { return _bitmap.Height; }
       }
