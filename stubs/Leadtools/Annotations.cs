@@ -58,15 +58,11 @@ namespace Leadtools.Annotations
       }
    }
 
+   /// <summary>Kept for the caller: only pixels are known here, so no resolution is needed.</summary>
    public class AnnUnitConverter
    {
-      private readonly float _dpiX;
-      private readonly float _dpiY;
-
       public AnnUnitConverter(float dpiX, float dpiY)
       {
-         _dpiX = dpiX;
-         _dpiY = dpiY;
       }
    }
 
@@ -119,7 +115,7 @@ namespace Leadtools.Annotations
       public Matrix Transform
       {
          get { return _transform; }
-         set { _transform = value; }
+         internal set { _transform = value; }
       }
 
       /// <summary>The object's transform followed by its container's: logical to control pixels.</summary>
@@ -177,7 +173,7 @@ namespace Leadtools.Annotations
 
    public class AnnRectangleObject : AnnObject
    {
-      public AnnRectangle Bounds { get; set; }
+      public AnnRectangle Bounds { get; internal set; }
       public AnnPen Pen { get; set; }
       public AnnBrush Brush { get; set; }
 

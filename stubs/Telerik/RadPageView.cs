@@ -23,7 +23,6 @@ namespace Telerik.WinControls.UI
    public class RadPageViewExplorerBarElement
    {
       private readonly RadPageView _owner;
-      private Font _font;
 
       internal RadPageViewExplorerBarElement(RadPageView owner)
       {
@@ -32,10 +31,8 @@ namespace Telerik.WinControls.UI
 
       public Font Font
       {
-         get { return _font ?? _owner.Font; }
          set
          {
-            _font = value;
             foreach (RadPageViewPage page in _owner.Pages)
                page.HeaderFont = value;
             _owner.PerformLayout();
