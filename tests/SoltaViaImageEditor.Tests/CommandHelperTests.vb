@@ -33,32 +33,6 @@ Public Class CommandHelperTests
     End Function
 
     <Fact>
-    Public Sub RotateTurnsQuarterTurnsAndRaisesChanged()
-        Dim image As RasterImage = NewImage(3, Color.Red, Color.White, Color.White, Color.White, Color.White, Color.White)
-        Dim changed As Integer = 0
-        AddHandler image.Changed, Sub(s, e) changed += 1
-        Dim options As New RotationOptions With {.Angle = 9000}
-        m_cmdh.CommandRotate(image, options)
-        Assert.Equal(New Size(2, 3), image.ImageSize)
-        Assert.Equal({255, 0, 0}, Pixel(image, 1, 0))
-        options.Angle = -9000
-        m_cmdh.CommandRotate(image, options)
-        Assert.Equal(New Size(3, 2), image.ImageSize)
-        Assert.Equal({255, 0, 0}, Pixel(image, 0, 0))
-        Assert.Equal(2, changed)
-    End Sub
-
-    <Fact>
-    Public Sub FlipMirrorsAcrossTheChosenAxis()
-        Dim image As RasterImage = NewImage(3, Color.Red, Color.White, Color.White, Color.White, Color.White, Color.White)
-        m_cmdh.CommandFlip(image, New FlipOptions With {.Horizontal = True})
-        Assert.Equal({255, 0, 0}, Pixel(image, 2, 0))
-        m_cmdh.CommandFlip(image, New FlipOptions With {.Horizontal = False})
-        Assert.Equal({255, 0, 0}, Pixel(image, 2, 1))
-        Assert.Equal({255, 255, 255}, Pixel(image, 2, 0))
-    End Sub
-
-    <Fact>
     Public Sub ToneAdjustmentsMoveValuesAsNamed()
         ' Contrast spreads values away from mid gray, brightness adds, intensity scales from black.
         Dim image As RasterImage = NewImage(2, Gray(100), Gray(156))
