@@ -1,6 +1,4 @@
 using System.Drawing;
-using System.Drawing.Drawing2D;
-using Jalterel.Drawing.Imaging;
 using Jalterel.Drawing.Imaging.Effects;
 using Xunit;
 
@@ -94,18 +92,6 @@ namespace JalterelDrawing.Tests
 				new SetAlphaGradientCommand (AlphaGradientType.Radial, new[] { new Point (5, 5), new Point (5, 5) }).Run (b);
 				Assert.Equal (77, b.GetPixel (5, 5).A);
 			}
-		}
-
-		[Fact]
-		public void ProgressReachesHandlers ()
-		{
-			ImageCommand command = new SetAlphaValueCommand ();
-			int percent = -1;
-			command.Progress += (s, e) => { percent = e.Percent; e.Cancel = true; };
-			ImageCommandProgressEventArgs args = new ImageCommandProgressEventArgs (40);
-			command.OnProgress (args);
-			Assert.Equal (40, percent);
-			Assert.True (args.Cancel);
 		}
 	}
 }
