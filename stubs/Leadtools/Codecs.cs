@@ -8,7 +8,6 @@ namespace Leadtools.Codecs
    public enum CodecResult
    {
       Success = 1,
-      Failure = -1,
       FileOpen = -2,
       FileFormat = -3,
       NotSupported = -4
