@@ -2,8 +2,8 @@ Imports System.Xml.Serialization
 Imports System.Collections.Generic
 
 ''' <summary>
-''' One page of a compilation: its Background and the items placed on it. XmlInclude lets Items
-''' hold ImageItem and ClipartItem objects and load them back through xsi:type.
+''' An item placed on a Sheet. XmlInclude lets a sheet's Items hold ImageItem and ClipartItem
+''' objects and load them back through xsi:type.
 ''' </summary>
 <Serializable()> _
 <XmlInclude(GetType(ImageItem))> _
@@ -12,6 +12,9 @@ Public Class SheetItem
 
 End Class
 
+''' <summary>
+''' One page of a compilation: its Background and the items placed on it.
+''' </summary>
 <Serializable()> _
 Public Class Sheet
     Inherits CompilationItem
