@@ -35,10 +35,6 @@ namespace TellaTo.Controls
             get { return textMetrics; }
         }
 
-        public FontItem()
-        {
-        }
-
         /// <summary>
         /// The family name, by which FontItemComparer sorts and searches; a heading gives its
         /// description.
