@@ -295,8 +295,8 @@ namespace TellaTo.Controls
         }
 
         /// <summary>
-        /// Each installed family is appended to installedFontItems. Add skips families that are
-        /// already listed, so calling this again adds nothing new.
+        /// Each installed family is inserted into installedFontItems at its sorted place. Families
+        /// that are already listed are skipped, so calling this again adds nothing new.
         /// </summary>
         protected void GetInstalledFonts()
         {
