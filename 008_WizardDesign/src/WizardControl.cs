@@ -44,7 +44,6 @@ namespace Wizard
 		public WizardPage SelectedPage
 		{
 			get { return _selectedPage; }
-			set { ActivatePage(value); }
 		}
 
 		/// <summary>
@@ -158,12 +157,6 @@ namespace Wizard
 		public int IndexOf(WizardPage page)
 		{
 			return List.IndexOf(page);
-		}
-
-		protected override void OnValidate(object value)
-		{
-			if (!(value is WizardPage))
-				throw new ArgumentException("Only a WizardPage can be added.", "value");
 		}
 
 		protected override void OnInsertComplete(int index, object value)
