@@ -98,8 +98,9 @@ public class ExportTests
         Directory.CreateDirectory(dir);
         string exe = Path.Combine(dir, "drawing.exe");
         WithView(Drawing.Replace("red", "#12ab34"), view => Assert.NotNull(Answering(DialogResult.OK, () => view.SaveAs(exe))));
-        Assert.True(File.Exists(Path.Combine(dir, "svgviewplus.dll")));
+        Assert.True(File.Exists(Path.Combine(dir, "SVGViewPlus.dll")));
         ProcessStartInfo start = new ProcessStartInfo("mono", "\"" + exe + "\"") { UseShellExecute = false, WorkingDirectory = dir };
+        start.EnvironmentVariables.Remove("MONO_IOMAP"); // as a user starts it: file names as they are
         using (Process program = Process.Start(start))
         {
             bool shown = false;

@@ -826,8 +826,7 @@ namespace SVGDOM
 			//Save file with .exe extension
 			File.Delete(exePath);
 			File.Move(cr.CompiledAssembly.Location, exePath);
-			// Scripts in the exported program compile against "svgviewplus.dll" beside it.
-			string svgLibPath = Path.GetDirectoryName(exePath) + "\\svgviewplus.dll";
+			string svgLibPath = Path.GetDirectoryName(exePath) + "\\SVGViewPlus.dll";
 			File.Copy(currAssembly.Location, svgLibPath, true);
 			// The library needs the assemblies it references beside it too, from the folder it was
 			// loaded from rather than a shadow copy.
