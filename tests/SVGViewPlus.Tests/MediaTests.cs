@@ -1,16 +1,43 @@
+using System.Drawing;
 using System.IO;
+using System.Reflection;
 using System.Windows.Forms;
-using MediaDevice;
+using SVGVIEW;
 using Xunit;
 
 [Collection("Viewer")]
 public class MediaTests
 {
+    const BindingFlags Inside = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Static | BindingFlags.Instance;
+
     static string MediaFile(string extension)
     {
         string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + extension);
         File.WriteAllBytes(file, new byte[16]);
         return file;
+    }
+
+    // The Multimedia.SoundFile that <audio> played last.
+    static object Sound
+    {
+        get { return typeof(SVGViewControl).Assembly.GetType("SVGDOM.CSVGAudioElement").GetField("Sound", Inside).GetValue(null); }
+    }
+
+    // The Multimedia.VideoFile of the <video> with this id, or null.
+    static object Video(ViewerRun run, string id)
+    {
+        object element = run.View.Document.getElementById(id);
+        return element.GetType().GetField("_video", Inside).GetValue(element);
+    }
+
+    static object Member(object media, string name)
+    {
+        return media.GetType().GetProperty(name, Inside).GetValue(media, null);
+    }
+
+    static string Status(object media)
+    {
+        return Member(media, "Status").ToString();
     }
 
     [Fact]
@@ -19,21 +46,21 @@ public class MediaTests
         string sound = MediaFile(".wav"), movie = MediaFile(".avi");
         using (ViewerRun run = new ViewerRun())
         {
+            object before = Sound;
             run.Load("<audio xlink:href='" + sound + "'/>");
-            Assert.True(run.Until(() => MediaPlayer.Last != null && MediaPlayer.Last.FileName == sound));
-            MediaPlayer audio = MediaPlayer.Last;
-            Assert.True(audio.Playing);
+            Assert.True(run.Until(() => Sound != before && Status(Sound) == "Playing"));
+            object audio = Sound;
 
-            run.Load("<video xlink:href='" + movie + "' x='10' y='20' width='60' height='40'/>");
-            Assert.False(audio.Playing);
-            MediaPlayer video = MediaPlayer.Last;
-            Assert.Equal(movie, video.FileName);
-            Assert.True(video.Playing && video.Repeat);
-            Assert.Same(run.View, video.Window.Parent);
-            Assert.Equal(new System.Drawing.Rectangle(10, 20, 60, 40), video.Window.Bounds);
+            run.Load("<video id='v' xlink:href='" + movie + "' x='10' y='20' width='60' height='40'/>");
+            Assert.Equal("Stopped", Status(audio));
+            object video = Video(run, "v");
+            Assert.Equal("Playing", Status(video));
+            Assert.True((bool)Member(video, "Repeat"));
+            Control window = (Control)Assert.Single(run.View.Controls);
+            Assert.Equal(new Rectangle(10, 20, 60, 40), window.Bounds);
 
             run.Load("<rect width='5' height='5'/>");
-            Assert.False(video.Playing);
+            Assert.Equal("Stopped", Status(video));
         }
     }
 
@@ -43,13 +70,15 @@ public class MediaTests
         string midi = MediaFile(".mid");
         using (ViewerRun run = new ViewerRun())
         {
+            object before = Sound;
             run.Load("<audio xlink:href='" + midi + "'/>");
-            MediaPlayer player = MediaPlayer.Last;
-            Assert.Equal(midi, player.FileName);
-            Assert.True(player.Playing);
+            object sound = Sound;
+            Assert.NotSame(before, sound);
+            Assert.Equal("Playing", Status(sound));
 
-            run.Load("<audio xlink:href='" + midi + ".missing'/><video xlink:href='" + midi + ".missing' width='10' height='10'/>");
-            Assert.Same(player, MediaPlayer.Last);
+            run.Load("<audio xlink:href='" + midi + ".missing'/><video id='v' xlink:href='" + midi + ".missing' width='10' height='10'/>");
+            Assert.Same(sound, Sound);
+            Assert.Null(Video(run, "v"));
             Assert.Empty(run.View.Controls);
         }
     }
