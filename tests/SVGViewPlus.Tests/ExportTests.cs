@@ -11,37 +11,21 @@ public class ExportTests
 {
     const string Drawing = "<svg xmlns=\"http://www.w3.org/2000/svg\" width=\"100\" height=\"100\"><rect x='20' y='20' width='40' height='40' fill='red'/></svg>";
 
-    // Shows the drawing in a 100 x 100 window, as the example host does, and hands the control on;
-    // on a UI thread of its own, as the other viewer tests do (Mono's WinForms hangs when the pool
-    // threads that xunit runs tests on own windows).
+    // Shows the drawing in a 100 x 100 window, as the example host does, and hands the control on.
     internal static void WithView(string svg, Action<SVGViewControl> act)
-    {
-        System.Runtime.ExceptionServices.ExceptionDispatchInfo error = null;
-        System.Threading.Thread ui = new System.Threading.Thread(() =>
-        {
-            try { ShowView(svg, act); }
-            catch (Exception e) { error = System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e); }
-        });
-        ui.SetApartmentState(System.Threading.ApartmentState.STA);
-        ui.Start();
-        Assert.True(ui.Join(120000), "the viewer thread did not end");
-        if (error != null) error.Throw();
-    }
-
-    static void ShowView(string svg, Action<SVGViewControl> act)
     {
         string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".svg");
         File.WriteAllText(file, svg);
-        using (Form form = new Form { ClientSize = new Size(100, 100) })
+        try
         {
-            SVGViewControl view = new SVGViewControl { Dock = DockStyle.Fill };
-            form.Controls.Add(view);
-            form.Show();
-            view.src = file;
-            Application.DoEvents();
-            try { act(view); }
-            finally { view.StopAnimation(); form.Close(); File.Delete(file); }
+            LoadTests.OnView(view =>
+            {
+                view.src = file;
+                Application.DoEvents();
+                act(view);
+            });
         }
+        finally { File.Delete(file); }
     }
 
     [Fact]

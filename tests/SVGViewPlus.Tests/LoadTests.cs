@@ -49,7 +49,7 @@ public class LoadTests
         });
         thread.SetApartmentState(ApartmentState.STA);
         thread.Start();
-        Assert.True(thread.Join(30000), "the view did not finish");
+        Assert.True(thread.Join(120000), "the view did not finish");
         if (error != null) throw new Exception(error.Message, error);
     }
 
