@@ -75,13 +75,16 @@ namespace JalterelDrawing.Tests
 		[Fact]
 		public void MaskSetsAlphaOnlyInsideDestinationRectangle ()
 		{
-			using (Bitmap b = Image (10, 10, 255))
-			using (Bitmap mask = new Bitmap (10, 10)) {
-				using (Graphics g = Graphics.FromImage (mask))
+			using (Bitmap b = Image (40, 20, 255))
+			using (Bitmap mask = new Bitmap (40, 20)) {
+				using (Graphics g = Graphics.FromImage (mask)) {
 					g.Clear (Color.FromArgb (255, 64, 64, 64));
-				new SetAlphaFromMaskCommand (mask) { DestinationRectangle = new Rectangle (0, 0, 5, 5) }.Run (b);
-				Assert.Equal (64, b.GetPixel (4, 4).A);
-				Assert.Equal (255, b.GetPixel (5, 5).A);
+					g.FillRectangle (new SolidBrush (Color.FromArgb (255, 191, 191, 191)), 20, 0, 20, 20);
+				}
+				new SetAlphaFromMaskCommand (mask) { DestinationRectangle = new Rectangle (10, 5, 20, 10) }.Run (b);
+				Assert.Equal (191, b.GetPixel (25, 10).A);
+				Assert.Equal (64, b.GetPixel (15, 10).A);
+				Assert.Equal (255, b.GetPixel (15, 2).A);
 			}
 		}
 

@@ -42,13 +42,15 @@ namespace Jalterel.Drawing.Imaging.Effects
 			if (area.Width <= 0 || area.Height <= 0) {
 				return;
 			}
-			BitmapData bd = bitmap.LockBits (area, ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb);
-			BitmapData md = _mask.LockBits (area, ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb);
+			// Both are locked whole and the area walked by offset: libgdiplus writes the bits of a
+			// locked rectangle that does not start at 0,0 back at 0,0.
+			BitmapData bd = bitmap.LockBits (new Rectangle (0, 0, bitmap.Width, bitmap.Height), ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb);
+			BitmapData md = _mask.LockBits (new Rectangle (0, 0, _mask.Width, _mask.Height), ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb);
 			unsafe {
 				byte* p = (byte*) (void*) bd.Scan0;
 				byte* m = (byte*) (void*) md.Scan0;
-				for (int y = 0; y < area.Height; y++) {
-					for (int x = 0; x < area.Width; x++) {
+				for (int y = area.Top; y < area.Bottom; y++) {
+					for (int x = area.Left; x < area.Right; x++) {
 						byte* mp = m + y * md.Stride + x * 4;
 						p [y * bd.Stride + x * 4 + 3] = (byte) ((mp [0] + mp [1] + mp [2]) / 3);
 					}
