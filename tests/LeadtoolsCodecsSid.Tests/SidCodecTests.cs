@@ -15,16 +15,17 @@ namespace LeadtoolsCodecsSid.Tests
 			DefaultCodec codec = (DefaultCodec) Activator.CreateInstance (Type.GetType ("Leadtools.Codecs.Sid.SidCodec, Leadtools.Codecs.Sid", true));
 			string file = Path.GetTempFileName ();
 			try {
-				File.WriteAllText (file, "msid");
+				// Not MrSID: only the decoder answers FileFormat; DefaultCodec's own answer is NotSupported.
+				File.WriteAllText (file, "GIF89a");
 				fixed (char* name = file) {
 					_INFODISPATCH info = new _INFODISPATCH { FileName = name };
 					_LOADDISPATCH load = new _LOADDISPATCH { FileName = name };
 					_ENUMDIMENSIONSDISPATCH enumDimensions = new _ENUMDIMENSIONSDISPATCH { FileName = name };
 					_GETDIMENSIONDISPATCH getDimension = new _GETDIMENSIONDISPATCH { FileName = name };
-					Assert.Equal ((int) CodecResult.Success, codec.fltInfo ((IntPtr) (&info)));
-					Assert.Equal ((int) CodecResult.NotSupported, codec.fltLoad ((IntPtr) (&load)));
-					Assert.Equal ((int) CodecResult.NotSupported, codec.fltEnumDimensions ((IntPtr) (&enumDimensions)));
-					Assert.Equal ((int) CodecResult.NotSupported, codec.fltGetDimension ((IntPtr) (&getDimension)));
+					Assert.Equal ((int) CodecResult.FileFormat, codec.fltInfo ((IntPtr) (&info)));
+					Assert.Equal ((int) CodecResult.FileFormat, codec.fltLoad ((IntPtr) (&load)));
+					Assert.Equal ((int) CodecResult.FileFormat, codec.fltEnumDimensions ((IntPtr) (&enumDimensions)));
+					Assert.Equal ((int) CodecResult.FileFormat, codec.fltGetDimension ((IntPtr) (&getDimension)));
 				}
 			}
 			finally {
