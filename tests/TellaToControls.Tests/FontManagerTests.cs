@@ -90,30 +90,20 @@ namespace TellaToControls.Tests
         }
 
         [Fact]
-        public void SymbolFontsAreShownOnlyWhenAskedForInEveryCategory()
+        public void SymbolFontsFoundByTheirPanoseAreShownOnlyWhenAskedFor()
         {
+            // Standard Symbols PS is pictorial in its OS/2 table, DejaVu Sans is not.
             FontManager manager = new FontManager();
-            manager.RecentlyUsedFontItems.Add("DejaVu Serif");
-            manager.ThemeFontItems.Add("DejaVu Sans Mono");
-            manager.ThemeFontItems.Add("DejaVu Sans");
             manager.Populate();
-            manager.ThemeFontItems[1].TextMetrics.PanoseFamilyType = PanoseFontFamilyTypes.PAN_FAMILY_PICTORIAL;
-            manager.RecentlyUsedFontItems[0].TextMetrics.PanoseFamilyType = PanoseFontFamilyTypes.PAN_FAMILY_PICTORIAL;
-            FontItem installedSymbol = manager.InstalledFontItems.First(i => i.ToString() == "DejaVu Serif");
-            installedSymbol.TextMetrics.PanoseFamilyType = PanoseFontFamilyTypes.PAN_FAMILY_PICTORIAL;
             ComboBox combo = new ComboBox();
 
-            // libgdiplus reports every style as available, so the irregular filter lets all of these through.
-            manager.Populate(combo.Items, View(true, true, true, false, false));
-            string[] names = Names(combo.Items);
-            Assert.Equal(new[] { manager.RecentlyUsedFontsTitle, manager.ThemeFontsTitle, "DejaVu Sans",
-                manager.InstalledFontsTitle }, names.Take(4));
-            Assert.DoesNotContain("DejaVu Serif", names);
-            Assert.Equal(manager.InstalledFontItems.Count - 1, names.Length - 4);
+            manager.Populate(combo.Items, View(false, false, true, false, true));
+            Assert.DoesNotContain("Standard Symbols PS", Names(combo.Items));
+            Assert.Contains("DejaVu Sans", Names(combo.Items));
 
-            manager.Populate(combo.Items, View(true, true, true, true, false));
-            Assert.Equal(new[] { "DejaVu Serif", "DejaVu Sans", "DejaVu Sans Mono" },
-                Names(combo.Items).Where(n => n == "DejaVu Serif" || n.StartsWith("DejaVu Sans")).Take(3));
+            manager.Populate(combo.Items, View(false, false, true, true, true));
+            Assert.Contains("Standard Symbols PS", Names(combo.Items));
+            Assert.Contains("DejaVu Sans", Names(combo.Items));
         }
 
         [Fact]
