@@ -92,9 +92,9 @@ namespace TellaToControls.Tests
         [Fact]
         public void SymbolFontsFoundByTheirPanoseAreShownOnlyWhenAskedFor()
         {
-            // Standard Symbols PS is pictorial in its OS/2 table, DejaVu Sans is not.
+            // Standard Symbols PS is pictorial in its OS/2 table, DejaVu Sans is not. The first
+            // Populate scans the installed fonts itself, as the example's does.
             FontManager manager = new FontManager();
-            manager.Populate();
             ComboBox combo = new ComboBox();
 
             manager.Populate(combo.Items, View(false, false, true, false, true));
