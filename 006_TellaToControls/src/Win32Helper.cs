@@ -8,6 +8,9 @@ namespace TellaTo.Controls
         private System.Drawing.Graphics graphics;
         IntPtr hdc;
 
+        [DllImport("gdi32")]
+        private static extern bool DeleteObject(IntPtr hObject);
+
         public Win32Helper(System.Drawing.Graphics graphics)
         {
             this.graphics = graphics;
@@ -31,7 +34,8 @@ namespace TellaTo.Controls
             byte result = 0;
 
             //select font to the hdc 
-            IntPtr prev = Win32.SelectObject(hdc, font.ToHfont());
+            IntPtr hFont = font.ToHfont();
+            IntPtr prev = Win32.SelectObject(hdc, hFont);
 
             //call the win32 native api twice
             //first call get the data size
@@ -57,6 +61,7 @@ namespace TellaTo.Controls
 
             // Reselect the previous object so the device context is left as found.
             Win32.SelectObject(hdc, prev);
+            DeleteObject(hFont);
 
             return (PanoseFontFamilyTypes)result;
         }

@@ -1,6 +1,7 @@
-/* Stands in for the Windows gdi32.dll, with the two functions TellaTo.Controls' Win32 class
- * imports (SelectObject, GetOutlineTextMetricsA); on Mono "gdi32" maps to libgdiplus, which has
- * neither. It keeps the selected object: on Mono, Font.ToHfont() hands over libgdiplus' font.
+/* Stands in for the Windows gdi32.dll, with the three functions TellaTo.Controls imports
+ * (SelectObject, DeleteObject, GetOutlineTextMetricsA); on Mono "gdi32" maps to libgdiplus, which
+ * has none of them. It keeps the selected object: on Mono, Font.ToHfont() hands over libgdiplus'
+ * font, which the Font itself frees, so DeleteObject has nothing to release.
  * The metrics call answers with an OUTLINETEXTMETRICA that holds the size field and the font's
  * PANOSE bytes, read from the OS/2 table of the file fontconfig matches to the font's family
  * name; a font without an OS/2 table keeps zeroes. */
@@ -29,6 +30,11 @@ void *SelectObject(void *hdc, void *obj)
     void *prev = selected;
     selected = obj;
     return prev;
+}
+
+int DeleteObject(void *obj)
+{
+    return obj != NULL;
 }
 
 /* Writes the family name of libgdiplus' font into utf8 as UTF-8; 0 if it has none. */
