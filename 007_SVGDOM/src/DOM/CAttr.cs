@@ -27,9 +27,9 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// Attributes is null on node types that carry no attribute collection, so this call
-			// can throw rather than return false.
-			return this.Attributes.Count > 0;
+			// Attributes is null on node types that carry no attribute collection, so that case
+			// reports false.
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
