@@ -36,7 +36,7 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			return this.Attributes.Count > 0;
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
