@@ -24,9 +24,9 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// A comment carries no attribute collection, so Attributes can be null and this can
-			// throw instead of returning false.
-			return this.Attributes.Count > 0;
+			// A comment carries no attribute collection, so Attributes can be null; that counts
+			// as having no attributes.
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
