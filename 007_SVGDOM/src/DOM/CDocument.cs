@@ -22,9 +22,9 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// A document has no attribute collection, so Attributes is null here and this call
-			// throws.
-			return this.Attributes.Count > 0;
+			// A document has no attribute collection, so Attributes is null here and this
+			// returns false.
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
@@ -69,7 +69,7 @@ namespace DOM
 		{
 			get
 			{
-				return this.ChildNodes as INodeList;
+				return new CNodeList(this.ChildNodes);
 			}
 		}
 
@@ -272,9 +272,8 @@ namespace DOM
 
 		public DOM.INodeList getElementsByTagName(string tagname)
 		{
-			// The XmlNodeList from System.Xml is cast directly, so this gives null unless that
-			// list implements INodeList; the NS variant below wraps it in CNodeList instead.
-			return this.GetElementsByTagName(tagname) as INodeList;
+			// The XmlNodeList from System.Xml is wrapped in CNodeList, as in the NS variant below.
+			return new CNodeList(this.GetElementsByTagName(tagname));
 		}
 
 		public DOM.INodeList getElementsByTagNameNS(string namespaceURI, string localName)
