@@ -28,9 +28,9 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// Fragments carry no attribute collection, so Attributes can be null and this can
-			// throw.
-			return this.Attributes.Count > 0;
+			// Fragments carry no attribute collection, so Attributes can be null and this
+			// reports false.
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
