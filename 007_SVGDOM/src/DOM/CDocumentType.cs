@@ -26,9 +26,9 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// A doctype carries no attribute collection, so Attributes can be null and this can
-			// throw.
-			return this.Attributes.Count > 0;
+			// A doctype carries no attribute collection, so Attributes can be null, which counts
+			// as having none.
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
