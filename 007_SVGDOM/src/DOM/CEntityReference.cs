@@ -28,9 +28,8 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// Entity references carry no attribute collection, so Attributes can be null and this
-			// can throw.
-			return this.Attributes.Count > 0;
+			// Entity references carry no attribute collection, so Attributes can be null.
+			return this.Attributes != null && this.Attributes.Count > 0;
 		}
 
 		public bool hasChildNodes()
