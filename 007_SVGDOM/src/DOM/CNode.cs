@@ -48,9 +48,8 @@ namespace DOM
 
 		public bool hasAttributes()
 		{
-			// Attributes is null for non-element nodes, so this throws on text, comment and
-			// similar nodes.
-			return (xmlNode.Attributes.Count > 0);
+			// Attributes is null for non-element nodes, so text, comment and similar nodes give false.
+			return (xmlNode.Attributes != null && xmlNode.Attributes.Count > 0);
 		}
 
 		public bool hasChildNodes()
@@ -60,9 +59,9 @@ namespace DOM
 
 		public DOM.INode insertBefore(DOM.INode newChild, DOM.INode refChild)
 		{
-			// A null refChild throws on the cast's field access instead of meaning "append".
+			// A null refChild means "append".
 			return new CNode(xmlNode.InsertBefore(((CNode)newChild).xmlNode,
-				((CNode)refChild).xmlNode));
+				refChild == null ? null : ((CNode)refChild).xmlNode));
 		}
 
 		public bool isSupported(string feature, string version)
@@ -107,9 +106,8 @@ namespace DOM
 		{
 			get
 			{
-				// Never returns null; with no child the wrapper holds a null node and later member
-				// access throws. The same goes for the other navigation getters.
-				return new CNode(xmlNode.FirstChild);
+				// Returns null when there is no child. The same goes for the other navigation getters.
+				return xmlNode.FirstChild == null ? null : new CNode(xmlNode.FirstChild);
 			}
 		}
 
@@ -117,7 +115,7 @@ namespace DOM
 		{
 			get
 			{
-				return new CNode(xmlNode.LastChild);
+				return xmlNode.LastChild == null ? null : new CNode(xmlNode.LastChild);
 			}
 		}
 
@@ -141,7 +139,7 @@ namespace DOM
 		{
 			get
 			{
-				return new DOM.CNode(xmlNode.NextSibling);
+				return xmlNode.NextSibling == null ? null : new DOM.CNode(xmlNode.NextSibling);
 			}
 		}
 
@@ -186,7 +184,7 @@ namespace DOM
 		{
 			get
 			{
-				return new CNode(xmlNode.ParentNode) ;
+				return xmlNode.ParentNode == null ? null : new CNode(xmlNode.ParentNode) ;
 			}
 		}
 
@@ -206,7 +204,7 @@ namespace DOM
 		{
 			get
 			{
-				return new CNode(xmlNode.PreviousSibling);
+				return xmlNode.PreviousSibling == null ? null : new CNode(xmlNode.PreviousSibling);
 			}
 		}
 
