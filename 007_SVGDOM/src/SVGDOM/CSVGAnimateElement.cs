@@ -36,8 +36,8 @@ namespace SVGDOM
         /// Interpolates between two path segment lists held in _Values at basePos and basePos + 1.
         /// The segments are paired by index, so the second list must have at least as many items as
         /// the first. A pair of segments whose types differ is dropped from the result, and the
-        /// output can then be shorter than the input. Note that percentDone is the progress through
-        /// the whole animation, not the fraction within this one pair.
+        /// output can then be shorter than the input. Note that percentDone is the fraction within
+        /// this one pair, not the progress through the whole animation.
         /// </summary>
         private void CalculatNewPathSegment(float percentDone, int basePos)
         {
@@ -391,11 +391,11 @@ namespace SVGDOM
                 case "from":
                     // An empty from or to attribute leaves the previously stored numeric value as
                     // it was.
-                    if (attributeValue.Length > 0)
+                    if ((attributeValue.Length > 0) && (_isAnimateColor == false) && (_isAnimatePointF == false))
                         this._fromValue = Convert.ToSingle(from.animVal);
                     break;
                 case "to":
-                    if (attributeValue.Length > 0)
+                    if ((attributeValue.Length > 0) && (_isAnimateColor == false) && (_isAnimatePointF == false))
                         this._toValue = Convert.ToSingle(to.animVal);
                     break;
             }
@@ -482,11 +482,12 @@ namespace SVGDOM
 
             _durationValue = CSVGParse.ExtractTimeValues(this.dur.animVal) * 1000;
 
-            // The base value is the target attribute read as a length. It is only refreshed when a
-            // values object exists but its text is empty, and it falls back to 0 if parsing fails.
+            // The base value is the target attribute read as a length. It is read when the values
+            // list is missing or empty, and it falls back to 0 if parsing fails. With no values list
+            // and no from value, from already holds the target's value, so the base is not read.
             _targetBaseValue = 0;
-            if (_values != null)
-                if ((_values.baseVal == null) || (_values.baseVal.Length == 0))
+            if ((_values != null) || (from.baseVal.Length > 0))
+                if ((_values == null) || (_values.baseVal == null) || (_values.baseVal.Length == 0))
                     try
                     {
                         ISvgLength iL = (ISvgLength)OwnerSVGElement.createSVGLength();
@@ -552,8 +553,8 @@ namespace SVGDOM
             }
 
             // Reads one key time per value. The keyTimes list must contain at least as many
-            // entries as _Values, and _Values must have been built above.
-            if (HasAttribute("keyTimes") == true)
+            // entries as _Values, and it is only read when _Values has been built above.
+            if ((HasAttribute("keyTimes") == true) && (_Values != null))
             {
                 System.Xml.XmlAttribute keyTimes = this.GetAttributeNode("keyTimes", Prefix);
                 this._keyTimeList = new ArrayList();
@@ -583,9 +584,9 @@ namespace SVGDOM
             float dd = (values.Length-1) * percentDone;
             float dd2 = dd % 1;
             int current = Convert.ToInt32(Math.Floor(dd));
-            // For PointF the list holds points rather than numbers, so the index is halved.
+            // For PointF the list already holds points, so the index is used as it is.
             if (_targetAttributeType == typeof(PointF))
-                _newValue = values[current/2];
+                _newValue = values[current];
             else
                 _newValue = values[current];
 
@@ -635,19 +636,19 @@ namespace SVGDOM
                             PointF p, p1, p2;
                             float pfx, pfy;
                             p = (PointF)_newValue;
-                            p1 = (PointF)values[(current / 2) + 1];
-                            p2 = (PointF)values[current / 2];
+                            p1 = (PointF)values[current + 1];
+                            p2 = (PointF)values[current];
                             pfx = p.X + ((p1.X - p2.X) * dd2);
                             p = (PointF)_newValue;
-                            p1 = (PointF)values[(current / 2) + 1];
-                            p2 = (PointF)values[current / 2];
+                            p1 = (PointF)values[current + 1];
+                            p2 = (PointF)values[current];
                             pfy = p.Y + ((p1.Y - p2.Y) * dd2);
                             _newValue = new PointF(pfx, pfy);
                         }
                     }
                     else if (_targetAttributeType == typeof(CSVGPathSeg))
                     {
-                        CalculatNewPathSegment(percentDone, current);
+                        CalculatNewPathSegment(dd2, current);
                     }
                 }
                 else
@@ -742,12 +743,12 @@ namespace SVGDOM
                 string strColor;
                 
                 // A values list stores Color objects, while from/to colours are kept as float
-                // channels and formatted as two-digit hex. Channels outside 0 to 255 are not
+                // channels and formatted as two-digit hex. Channels outside 0 to 255 are
                 // clamped before formatting.
                 if (this._motionType == animateMotionType.ANIMATE_MOTION_VALUES)
                     strColor = MiscGraphics.MakeColorRGB((Color)_newValue);
                 else
-                    strColor = "#" + ((Int64)_newValueR).ToString("x2") + ((Int64)_newValueG).ToString("x2") + ((Int64)_newValueB).ToString("x2");
+                    strColor = "#" + ((Int64)Math.Max(0f, Math.Min(255f, _newValueR))).ToString("x2") + ((Int64)Math.Max(0f, Math.Min(255f, _newValueG))).ToString("x2") + ((Int64)Math.Max(0f, Math.Min(255f, _newValueB))).ToString("x2");
                 ((CSVGElement)targetElement).LoadValueOnNodeChange(this.attributeName.animVal, strColor);
             }
         }
@@ -787,7 +788,7 @@ namespace SVGDOM
                 int repeatCounter=0;
                 if ((repeatCount.animVal != "indefinite") && (repeatCount.animVal.Length!=0))
                 {
-                    repeatCounter = Convert.ToInt32(repeatCount.animVal);
+                    repeatCounter = (int)Math.Floor(Convert.ToDouble(repeatCount.animVal, System.Globalization.CultureInfo.InvariantCulture));
                     // An event-started animation without a fixed begin stops and resets itself
                     // once the repeat count is reached, so that the next event can start it again
                     // from zero.
@@ -818,10 +819,10 @@ namespace SVGDOM
                             percentDone = (float)Math.Round(percentDone);
                         if (this._isAnimatePointF == false)
                         {
-                            // Both branches give the same sum. The accumulator carries over from
-                            // earlier iterations.
+                            // The additive branch also adds the target base value. The accumulator
+                            // carries over from earlier iterations.
                             if (_isAdditive)
-                                _newValue = _fromValue +
+                                _newValue = _targetBaseValue + _fromValue +
                                   _newValueAccumulator +
                                   ((_toValue - _fromValue) * percentDone);
                             else
@@ -894,7 +895,7 @@ namespace SVGDOM
                 if ((repeatCount.animVal != "indefinite") && 
                     (repeatCount.animVal.Length != 0) &&
                     (_lastIterationCount != _iterationCount) &&
-                    (Convert.ToInt32(repeatCount.animVal) > _iterationCount))
+                    (repeatCounter > _iterationCount))
                 {
                     if (_isAccumulate)
                         if (!_isAnimateColor)
@@ -912,9 +913,10 @@ namespace SVGDOM
                     this._lastIterationCount = _iterationCount;
                 }
 
-                // percentDone is exactly 1 only when it was forced to 1 on the last repeat, so
-                // this is where the animation ends.
-                if (percentDone == 1.0)
+                // The last repeat has been reached, so this is where the animation ends.
+                if ((repeatCount.animVal != "indefinite") &&
+                    (repeatCount.animVal.Length != 0) &&
+                    (repeatCounter == _iterationCount))
                 {
                     this.endElement();
                 }
