@@ -425,7 +425,9 @@ namespace SVGDOM{
 						_by.animVal = attrValue;
 						break;
 					case "begin":
-						_begin = new CSVGAnimatedString();
+						if(_begin == null){
+							_begin = new CSVGAnimatedString();
+						}
 						_begin.animVal = attrValue;
 						break;
 					case "end":
@@ -560,7 +562,7 @@ namespace SVGDOM{
 					// several such entries, the same end handler is connected once for each of
 					// them.
 					if(_beginList[j].Length > 0 && _end.baseVal.Length>0 && !Char.IsNumber(_beginList[j][0])) {
-						if (_end.baseVal.IndexOf('.') != -1 || Char.IsLetter(_beginList[j][0])) 
+						if (!Char.IsDigit(_end.baseVal[0]) && (_end.baseVal.IndexOf('.') != -1 || Char.IsLetter(_end.baseVal[0]))) 
 						{
 							ConnectEvent("end",_end.baseVal);
 							_endsOnEvent = true;
