@@ -32,8 +32,8 @@ namespace SVGDOM
 
 
 		/// <summary>
-		/// Built on first access from the current animated values and kept until Reset disposes it,
-		/// so later changes to cx, cy or r do not show here before Reset.
+		/// Built on first access from the current animated values and kept until Reset or a change
+		/// to an attribute disposes it.
 		/// </summary>
 		public System.Drawing.Drawing2D.GraphicsPath AssembledPath
 		{
@@ -93,16 +93,28 @@ namespace SVGDOM
 			switch(attributeName)
 			{
 				case "cx":
-					// Convert.ToSingle uses the current culture and accepts plain numbers only;
-					// text with units throws here and is not caught.
-					_cx.animVal.value										= System.Convert.ToSingle(attributeValue);
+					// Parsed as a length, like the loaded value, so units and percentages are taken.
+					_cx.animVal.valueAsString								= attributeValue;
 					break;
 				case "cy":
-					_cy.animVal.value										= System.Convert.ToSingle(attributeValue);
+					_cy.animVal.valueAsString								= attributeValue;
 					break;
 				case "r":
-					_r.animVal.value										= System.Convert.ToSingle(attributeValue);
+					_r.animVal.valueAsString								= attributeValue;
 					break;
+			}
+			mutexPointInElem.WaitOne();
+			try
+			{
+				if(_graphicspath != null)
+				{
+					_graphicspath.Dispose();
+					_graphicspath										= null;
+				}
+			}
+			finally
+			{
+				mutexPointInElem.ReleaseMutex();
 			}
 			// The bounding box follows every change, whichever attribute was changed.
 			SetBoundingBox();
