@@ -47,6 +47,27 @@ namespace SVGDOM
 				_value											= -1;
 				return;
 			}
+			if (_valueAsString.EndsWith("min") == true)
+			{
+				// value should be in minutes
+				_value											= System.Convert.ToSingle(_valueAsString.Replace("min", "")) * 60.0f;
+				return;
+			}
+			if (_valueAsString.EndsWith("h") == true)
+			{
+				// value should be in hours
+				_value											= System.Convert.ToSingle(_valueAsString.Replace("h", "")) * 3600.0f;
+				return;
+			}
+			if (_valueAsString.Contains(":") == true)
+			{
+				// full or partial clock value, hours:minutes:seconds or minutes:seconds
+				string[]						parts				= _valueAsString.Split(':');
+				_value											= 0.0f;
+				foreach (string part in parts)
+					_value										= _value * 60.0f + System.Convert.ToSingle(part);
+				return;
+			}
 			// no symbols found, let's just take the value as seconds
 			_value												= System.Convert.ToSingle(_valueAsString);
 		}
