@@ -90,19 +90,32 @@ namespace SVGDOM
 			switch(attributeName)
 			{
 				case "cx":
-					_cx.animVal.value = System.Convert.ToSingle(attributeValue);
+					_cx.animVal.valueAsString = attributeValue;
 					break;
 				case "cy":
-					_cy.animVal.value = System.Convert.ToSingle(attributeValue);
+					_cy.animVal.valueAsString = attributeValue;
 					break;
 				case "rx":
-					_rx.animVal.value = System.Convert.ToSingle(attributeValue);
+					_rx.animVal.valueAsString = attributeValue;
 					break;
 				case "ry":
-					_ry.animVal.value = System.Convert.ToSingle(attributeValue);
+					_ry.animVal.valueAsString = attributeValue;
 					break;
 			}
 			
+			mutexPointInElem.WaitOne();
+			try
+			{
+				if (_graphicspath != null)
+				{
+					_graphicspath.Dispose();
+					_graphicspath = null;
+				}
+			}
+			finally
+			{
+				mutexPointInElem.ReleaseMutex();
+			}
 			//Set new Bounding Box!
 			SetBoundingBox();
 			return true;
