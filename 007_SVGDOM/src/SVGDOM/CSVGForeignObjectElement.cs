@@ -63,18 +63,18 @@ namespace SVGDOM
 			switch(attributeName)
 			{
 				case "x":
-					// Convert.ToSingle parses plain numbers only and uses the current culture, so
-					// a value with units such as "10px" throws here, unlike the base-value path.
-					_x.animVal.value = System.Convert.ToSingle(attributeValue);
+					// The value is parsed as a length, so units such as "10px" are handled
+					// the same way as on the base-value path.
+					_x.animVal.valueAsString = attributeValue;
 					break;
 				case "y":
-					_y.animVal.value = System.Convert.ToSingle(attributeValue);
+					_y.animVal.valueAsString = attributeValue;
 					break;
 				case "width":
-					_width.animVal.value = System.Convert.ToSingle(attributeValue);
+					_width.animVal.valueAsString = attributeValue;
 					break;
 				case "height":
-					_height.animVal.value = System.Convert.ToSingle(attributeValue);
+					_height.animVal.valueAsString = attributeValue;
 					break;
 			}
 			// Unlike the ellipse, a change here does not refresh the bounding box, which keeps the
