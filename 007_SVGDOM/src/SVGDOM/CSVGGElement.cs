@@ -152,7 +152,7 @@ namespace SVGDOM
 			{
 				XmlElement element = OwnerDocument.GetElementById(SpecialClipPathID);
 				SvgClipPathElement clipPathElement = element as SvgClipPathElement;
-				GraphicsPath gp = clipPathElement.GetGraphicsPath();
+				GraphicsPath gp = clipPathElement != null ? clipPathElement.GetGraphicsPath() : null;
 				if (gp != null)
 				{
 					Region reg = new Region(gp);
