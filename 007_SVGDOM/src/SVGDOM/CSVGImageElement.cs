@@ -93,16 +93,16 @@ namespace SVGDOM
 			switch (attributeName)
 			{
 				case "x":
-					_x.animVal.value = Convert.ToSingle(attributeValue);
+					_x.animVal.valueAsString = attributeValue;
 					break;
 				case "y":
-					_y.animVal.value = Convert.ToSingle(attributeValue);
+					_y.animVal.valueAsString = attributeValue;
 					break;
 				case "width":
-					_width.animVal.value = Convert.ToSingle(attributeValue);
+					_width.animVal.valueAsString = attributeValue;
 					break;
 				case "height":
-					_height.animVal.value = Convert.ToSingle(attributeValue);
+					_height.animVal.valueAsString = attributeValue;
 					break;
 				case "href":
 					_href.animVal = attributeValue;
@@ -121,9 +121,10 @@ namespace SVGDOM
 		{
 			if (this.Display != SVGDOM.objectVisibilityType.VISIBILITY_HIDDEN && this.Visibility != SVGDOM.objectVisibilityType.VISIBILITY_HIDDEN)
 			{
+				GraphicsState einState = null;
 				try
 				{
-					GraphicsState einState = this.ApplyTransforms(this, g);
+					einState = this.ApplyTransforms(this, g);
 					float opacity = this.Opacity;
 					if ((this.Visibility == SVGDOM.objectVisibilityType.VISIBILITY_HIDDEN) || (0f == opacity))
 					{
@@ -303,12 +304,12 @@ namespace SVGDOM
 										if (screenRect.Width > screenRect.Height)
 										{
 											aspectRatio = imgRect.Width/(float)imgRect.Height; 
-											screenRect.Width = (int) (screenRect.Height/aspectRatio);
+											screenRect.Width = (int) (screenRect.Height*aspectRatio);
 										}
 										else
 										{
 											aspectRatio = imgRect.Height/(float)imgRect.Width; 
-											screenRect.Height = (int) (screenRect.Width/aspectRatio);
+											screenRect.Height = (int) (screenRect.Width*aspectRatio);
 										}
 									}
 									else
@@ -335,7 +336,7 @@ namespace SVGDOM
 											float delta = screenRect.Width;
 											
 											aspectRatio = imgRect.Width/(float)imgRect.Height; 
-											screenRect.Width = (int) (screenRect.Height/aspectRatio);
+											screenRect.Width = (int) (screenRect.Height*aspectRatio);
 											
 											delta -= screenRect.Width;
 											screenRect.X += (int)delta / 2;
@@ -345,7 +346,7 @@ namespace SVGDOM
 											float delta = screenRect.Height;
 											
 											aspectRatio = imgRect.Height/(float)imgRect.Width; 
-											screenRect.Height = (int) (screenRect.Width/aspectRatio);
+											screenRect.Height = (int) (screenRect.Width*aspectRatio);
 
 											delta -= screenRect.Height;
 											screenRect.Y += (int)delta / 2;
@@ -385,7 +386,7 @@ namespace SVGDOM
 											float delta = screenRect.Width;
 											
 											aspectRatio = imgRect.Width/(float)imgRect.Height; 
-											screenRect.Width = (int) (screenRect.Height/aspectRatio);
+											screenRect.Width = (int) (screenRect.Height*aspectRatio);
 											
 											delta -= screenRect.Width;
 											screenRect.X += (int)delta;
@@ -395,7 +396,7 @@ namespace SVGDOM
 											float delta = screenRect.Height;
 											
 											aspectRatio = imgRect.Height/(float)imgRect.Width; 
-											screenRect.Height = (int) (screenRect.Width/aspectRatio);
+											screenRect.Height = (int) (screenRect.Width*aspectRatio);
 
 											delta -= screenRect.Height;
 											screenRect.Y += (int)delta;
@@ -430,7 +431,8 @@ namespace SVGDOM
 						
 						if (par != null && par.animVal.align == SVGPreserveAspectRatioType.SVG_PRESERVEASPECTRATIO_NONE)
 						{
-							g.DrawImageUnscaled(bmp, screenRect);
+							g.DrawImage(bmp, screenRect, imgRect.X, imgRect.Y, imgRect.Width, imgRect.Height, 
+								GraphicsUnit.Pixel, imageAttr);
 						}
 						else
 						{
@@ -443,8 +445,13 @@ namespace SVGDOM
 						g.Restore(einState);
 					}
 				}
-				catch (Exception)
+				catch (Exception ex)
 				{
+					this.LastException = ex;
+					if (einState != null)
+					{
+						g.Restore(einState);
+					}
 				}
 			}
 
@@ -524,7 +531,7 @@ namespace SVGDOM
 			_bbox.X = x.animVal.value;
 			_bbox.Y = y.animVal.value;
 			_bbox.Width = width.animVal.value;
-			_bbox.Height = height.animVal.value*2;
+			_bbox.Height = height.animVal.value;
 		}
 
 		#region SVGImageElement Members
