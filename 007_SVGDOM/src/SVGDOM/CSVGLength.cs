@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 
 namespace SVGDOM
 {
@@ -86,63 +87,63 @@ namespace SVGDOM
 			{
 				tempValue = _valueAsString.Replace("cm", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_CM);
 			}
 			else if (_valueAsString.EndsWith("mm"))
 			{
 				tempValue = _valueAsString.Replace("mm", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_MM);
 			}
 			else if (_valueAsString.EndsWith("in"))
 			{
 				tempValue = _valueAsString.Replace("in", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_IN);
 			}
 			else if (_valueAsString.EndsWith("%"))
 			{
 				tempValue = _valueAsString.Replace("%", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_PERCENTAGE);
 			}
 			else if (_valueAsString.EndsWith("em"))
 			{
 				tempValue = _valueAsString.Replace("em", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_EMS);
 			}
 			else if (_valueAsString.EndsWith("ex"))
 			{
 				tempValue = _valueAsString.Replace("ex", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_EXS);
 			}
 			else if (_valueAsString.EndsWith("px"))
 			{
 				tempValue = _valueAsString.Replace("px", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_PX);
 			}
 			else if (_valueAsString.EndsWith("pt"))
 			{
 				tempValue = _valueAsString.Replace("pt", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_PT);
 			}
 			else if (_valueAsString.EndsWith("pc"))
 			{
 				tempValue = _valueAsString.Replace("pc", "");
 				tempValue.Trim();
-				_valueInSpecifiedUnits = Convert.ToSingle(tempValue);
+				_valueInSpecifiedUnits = Convert.ToSingle(tempValue, CultureInfo.InvariantCulture);
 				this.convertToSpecifiedUnits(SVGLengthType.SVG_LENGTHTYPE_PC);
 			}
 			else if (this._valueAsString=="")
@@ -151,7 +152,7 @@ namespace SVGDOM
 			}
 			else
 			{
-				_valueInSpecifiedUnits = Convert.ToSingle(_valueAsString);
+				_valueInSpecifiedUnits = Convert.ToSingle(_valueAsString, CultureInfo.InvariantCulture);
 				_value = _valueInSpecifiedUnits;
 				_unitType = SVGLengthType.SVG_LENGTHTYPE_NUMBER;
 			}
