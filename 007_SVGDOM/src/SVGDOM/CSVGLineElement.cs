@@ -117,23 +117,28 @@ namespace SVGDOM
             switch (attributeName)
             {
                 case "x1":
-                    // Convert.ToSingle takes a plain number in the current culture, so a value
-                    // with units such as "10px" throws here, and this method does not catch it.
-                    _x1.animVal.value = Convert.ToSingle(attributeValue);
+                    // The value is parsed as a length string, so a value with units such as
+                    // "10px" is accepted.
+                    _x1.animVal.valueAsString = attributeValue;
                     break;
                 case "y1":
-                    _y1.animVal.value = Convert.ToSingle(attributeValue);
+                    _y1.animVal.valueAsString = attributeValue;
                     break;
                 case "x2":
-                    _x2.animVal.value = Convert.ToSingle(attributeValue);
+                    _x2.animVal.valueAsString = attributeValue;
                     break;
                 case "y2":
-                    _y2.animVal.value = Convert.ToSingle(attributeValue);
+                    _y2.animVal.valueAsString = attributeValue;
                     break;
             }
             
             // The box is rebuilt on every change, even for attributes that are not coordinates.
-            // The cached path is not cleared here, so AssembledPath can still return the old line.
+            // The cached path is cleared here, so AssembledPath rebuilds it from the new values.
+            if (_graphicspath != null)
+            {
+                _graphicspath.Dispose();
+                _graphicspath = null;
+            }
             SetBoundingBox();
             return true;
         }
@@ -177,9 +182,11 @@ namespace SVGDOM
                 // _bbox and the path use untransformed values.
                 pt = this.TransformPoint(pt);
 
-                // A horizontal or vertical line has a box of zero height or width. A point on such
-                // a line may then fail this check and never reach the outline test.
-                if (!this._bbox.Contains(pt))
+                // The box is widened by half the stroke width, so a horizontal or vertical line
+                // with a box of zero height or width can still reach the outline test.
+                float half = this.StrokeWidth / 2;
+                if (pt.X < this._bbox.X - half || pt.X > this._bbox.X + this._bbox.Width + half ||
+                    pt.Y < this._bbox.Y - half || pt.Y > this._bbox.Y + this._bbox.Height + half)
                 {
                     return false;
                 }
@@ -263,7 +270,7 @@ namespace SVGDOM
         private GraphicsPath _graphicspath;
         /// <summary>
         /// The path is built lazily from the animated values at the time of the first call, and it
-        /// is rebuilt only after Reset has cleared it.
+        /// is rebuilt only after Reset or a runtime attribute change has cleared it.
         /// </summary>
         public GraphicsPath AssembledPath
         {
