@@ -77,16 +77,16 @@ namespace SVGDOM
 			switch (attributeName)
 			{
 				case "x1":
-					_x1.animVal.value = System.Convert.ToSingle(attributeValue);
+					_x1.animVal.valueAsString = attributeValue;
 					break;
 				case "y1":
-					_y1.animVal.value = System.Convert.ToSingle(attributeValue);
+					_y1.animVal.valueAsString = attributeValue;
 					break;
 				case "x2":
-					_x2.animVal.value = System.Convert.ToSingle(attributeValue);
+					_x2.animVal.valueAsString = attributeValue;
 					break;
 				case "y2":
-					_y2.animVal.value = System.Convert.ToSingle(attributeValue);
+					_y2.animVal.valueAsString = attributeValue;
 					break;
 			}
 
