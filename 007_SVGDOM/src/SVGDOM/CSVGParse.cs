@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Specialized;
+using System.Globalization;
 
 namespace SVGDOM
 {
@@ -28,18 +29,30 @@ namespace SVGDOM
                 // anyway.
                 temp.Trim();
                 // The "ms" test must come before "s", because "ms" also ends in "s".
-                return Convert.ToSingle(temp) / 1000;
+                return Convert.ToSingle(temp, CultureInfo.InvariantCulture) / 1000;
             }
             else if (valueAsString.EndsWith("s"))
             {
                 string x = valueAsString.Replace("s", "");
                 x.Trim();
-                return Convert.ToSingle(x);
+                return Convert.ToSingle(x, CultureInfo.InvariantCulture);
             }
             else if (valueAsString.EndsWith("media"))
                 return -1;
+            else if (valueAsString.EndsWith("min"))
+                return Convert.ToSingle(valueAsString.Replace("min", ""), CultureInfo.InvariantCulture) * 60;
+            else if (valueAsString.EndsWith("h"))
+                return Convert.ToSingle(valueAsString.Replace("h", ""), CultureInfo.InvariantCulture) * 3600;
+            else if (valueAsString.Contains(":"))
+            {
+                // Full or partial clock value, hours:minutes:seconds or minutes:seconds.
+                float seconds = 0;
+                foreach (string part in valueAsString.Split(':'))
+                    seconds = seconds * 60 + Convert.ToSingle(part, CultureInfo.InvariantCulture);
+                return seconds;
+            }
             else
-                return Convert.ToSingle(valueAsString);
+                return Convert.ToSingle(valueAsString, CultureInfo.InvariantCulture);
         }
 
         /// <summary>
