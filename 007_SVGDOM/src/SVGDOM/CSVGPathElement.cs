@@ -3,6 +3,7 @@ using System.Collections.Specialized;
 
 using System.Drawing;
 using System.Drawing.Drawing2D;
+using System.Globalization;
 
 using SVGDOM.Internal;
 
@@ -867,7 +868,7 @@ namespace SVGDOM
 				ee = ee;
 			}
 
-			if(HasAttribute("marker-start"))
+			if(HasAttribute("marker-start") && this.AssembledPath.PointCount > 1)
 			{
 				// The start marker is oriented along the first path segment, from the second point
 				// toward the first.
@@ -875,7 +876,7 @@ namespace SVGDOM
 					this.AssembledPath.PathPoints[1], this.AssembledPath.PathPoints[0]);
 			}
 
-			if(HasAttribute("marker-end"))
+			if(HasAttribute("marker-end") && this.AssembledPath.PointCount > 1)
 			{
 				// The end marker is oriented from the next-to-last point toward the last one.
 				AddMarkers(g, this, 1, this.AssembledPath.PathPoints[this.AssembledPath.PointCount-2], this.AssembledPath.PathPoints[this.AssembledPath.PointCount-1]);
@@ -902,10 +903,10 @@ namespace SVGDOM
 			{
 				string Coords = "";
 				char tmp = CommandsString[i];
-				// A number token starts with a digit or a sign. A sign inside a number is taken
+				// A number token starts with a digit, a sign or a decimal point. A sign inside a number is taken
 				// only right after e or E, so "10-5" splits into "10" and "-5", while "1e-5" stays
 				// one token.
-				if(Char.IsDigit(tmp) || tmp=='-' || tmp == '+')
+				if(Char.IsDigit(tmp) || tmp=='-' || tmp == '+' || tmp == '.')
 				{
 					Coords += tmp;
 					while(true)
@@ -1020,9 +1021,9 @@ namespace SVGDOM
 				{
 					case 'A':
 						CSVGPathSegArcAbs curr = new CSVGPathSegArcAbs();
-						curr.r1 = float.Parse(CommandsList[i+1]);
-						curr.r2 = float.Parse(CommandsList[i+2]);
-						curr.angle = float.Parse(CommandsList[i+3]);
+						curr.r1 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						curr.r2 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						curr.angle = float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
 						// Arc flags are parsed as integers, and any nonzero value counts as set.
 						if(int.Parse(CommandsList[i+4])==0)
 							curr.largeArcFlag = false;
@@ -1032,38 +1033,38 @@ namespace SVGDOM
 							curr.sweepFlag = false;
 						else
 							curr.sweepFlag = true;
-						curr.x = float.Parse(CommandsList[i+6]);
-						curr.y = float.Parse(CommandsList[i+7]);
+						curr.x = float.Parse(CommandsList[i+6], CultureInfo.InvariantCulture);
+						curr.y = float.Parse(CommandsList[i+7], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(curr);
 						break;
 					case 'C':
 						CSVGPathSegCurvetoCubicAbs curre = new CSVGPathSegCurvetoCubicAbs();
-						curre.x1 = float.Parse(CommandsList[i+1]);
-						curre.y1 = float.Parse(CommandsList[i+2]);
-						curre.x2 = float.Parse(CommandsList[i+3]);
-						curre.y2 = float.Parse(CommandsList[i+4]);
-						curre.x = float.Parse(CommandsList[i+5]);
-						curre.y = float.Parse(CommandsList[i+6]);
+						curre.x1 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						curre.y1 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						curre.x2 = float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
+						curre.y2 = float.Parse(CommandsList[i+4], CultureInfo.InvariantCulture);
+						curre.x = float.Parse(CommandsList[i+5], CultureInfo.InvariantCulture);
+						curre.y = float.Parse(CommandsList[i+6], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(curre);
 						break;
 					case 'H': 
 						CSVGPathSegLinetoHorizontalAbs currhe = new CSVGPathSegLinetoHorizontalAbs();
-						currhe.x = float.Parse(CommandsList[i+1]);
+						currhe.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currhe);
 						break;
 					case 'L':
 					{
 						CSVGPathSegLinetoAbs currl = new CSVGPathSegLinetoAbs();
-						currl.x = float.Parse(CommandsList[i+1]);
-						currl.y = float.Parse(CommandsList[i+2]);
+						currl.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currl.y = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currl);
 						break;
 					}
 					case 'M':
 					{
 						CSVGPathSegMovetoAbs currm = new CSVGPathSegMovetoAbs();
-						currm.x = float.Parse(CommandsList[i+1]);
-						currm.y = float.Parse(CommandsList[i+2]);
+						currm.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currm.y = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currm);
 						// Extra coordinate pairs after a moveto are implicit linetos, so the
 						// repeat below uses L, or l for m.
@@ -1074,35 +1075,35 @@ namespace SVGDOM
 					{
 						// 0 - cointrol x, 1 - control y, 2 - point x, 3 - point y
 						CSVGPathSegCurvetoQuadraticAbs currq = new CSVGPathSegCurvetoQuadraticAbs();
-						currq.x1 = float.Parse(CommandsList[i+1]);
-						currq.y1 = float.Parse(CommandsList[i+2]);
-						currq.x = float.Parse(CommandsList[i+3]);
-						currq.y = float.Parse(CommandsList[i+4]);
+						currq.x1 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currq.y1 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						currq.x = float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
+						currq.y = float.Parse(CommandsList[i+4], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currq);
 						break;
 					}
 					case 'S':
 					{
 						CSVGPathSegCurvetoCubicSmoothAbs currs = new CSVGPathSegCurvetoCubicSmoothAbs();
-						currs.x2 = float.Parse(CommandsList[i+1]);
-						currs.y2 = float.Parse(CommandsList[i+2]);
-						currs.x =  float.Parse(CommandsList[i+3]);
-						currs.y =  float.Parse(CommandsList[i+4]);
+						currs.x2 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currs.y2 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						currs.x =  float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
+						currs.y =  float.Parse(CommandsList[i+4], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currs);
 						break;
 					}
 					case 'T':
 					{
 						CSVGPathSegCurvetoQuadraticSmoothAbs currt = new CSVGPathSegCurvetoQuadraticSmoothAbs();
-						currt.x = float.Parse(CommandsList[i+1]);
-						currt.y = float.Parse(CommandsList[i+2]);
+						currt.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currt.y = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currt);
 						break;
 					}
 					case 'V':
 					{
 						CSVGPathSegLinetoVerticalAbs currv = new CSVGPathSegLinetoVerticalAbs();
-						currv.y = float.Parse(CommandsList[i+1]);
+						currv.y = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currv);
 						break;
 					}
@@ -1116,16 +1117,16 @@ namespace SVGDOM
 					case 'l':
 					{
 						CSVGPathSegLinetoRel currlr = new CSVGPathSegLinetoRel();
-						currlr.x = float.Parse(CommandsList[i+1]);
-						currlr.y = float.Parse(CommandsList[i+2]);
+						currlr.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currlr.y = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currlr);
 						break;
 					}
 					case 'm':
 					{
 						CSVGPathSegMovetoRel currlm = new CSVGPathSegMovetoRel();
-						currlm.x = float.Parse(CommandsList[i+1]);
-						currlm.y = float.Parse(CommandsList[i+2]);
+						currlm.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currlm.y = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currlm);
 						c = 'l';
 						break;
@@ -1134,44 +1135,44 @@ namespace SVGDOM
 					{
 						// 0 - control x, 1 - control y, 2 - point x, 3 - point y
 						CSVGPathSegCurvetoQuadraticRel currqr = new CSVGPathSegCurvetoQuadraticRel();
-						currqr.x1 = float.Parse(CommandsList[i+1]);
-						currqr.y1 = float.Parse(CommandsList[i+2]);
-						currqr.x = float.Parse(CommandsList[i+3]);
-						currqr.y = float.Parse(CommandsList[i+4]);
+						currqr.x1 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currqr.y1 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						currqr.x = float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
+						currqr.y = float.Parse(CommandsList[i+4], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currqr);
 						break;
 					}
 					case 's':
 					{
 						CSVGPathSegCurvetoCubicSmoothRel currsr = new CSVGPathSegCurvetoCubicSmoothRel();
-						currsr.x2 = float.Parse(CommandsList[i+1]);
-						currsr.y2 = float.Parse(CommandsList[i+2]);
-						currsr.x =  float.Parse(CommandsList[i+3]);
-						currsr.y =  float.Parse(CommandsList[i+4]);
+						currsr.x2 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currsr.y2 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						currsr.x =  float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
+						currsr.y =  float.Parse(CommandsList[i+4], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currsr);
 						break;
 					}
 					case 't':
 					{
 						CSVGPathSegCurvetoQuadraticSmoothRel currtr = new CSVGPathSegCurvetoQuadraticSmoothRel();
-						currtr.x = float.Parse(CommandsList[i+1]);
-						currtr.y = float.Parse(CommandsList[i+2]);
+						currtr.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currtr.y = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currtr);
 						break;
 					}
 					case 'v':
 					{
 						CSVGPathSegLinetoVerticalRel currvr = new CSVGPathSegLinetoVerticalRel();
-						currvr.y = float.Parse(CommandsList[i+1]);
+						currvr.y = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currvr);
 						break;
 					}
 					case 'a':
 					{
 						CSVGPathSegArcRel currar = new CSVGPathSegArcRel();
-						currar.r1 = float.Parse(CommandsList[i+1]);
-						currar.r2 = float.Parse(CommandsList[i+2]);
-						currar.angle = float.Parse(CommandsList[i+3]);
+						currar.r1 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currar.r2 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						currar.angle = float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
 						if(int.Parse(CommandsList[i+4])==0)
 							currar.largeArcFlag = false;
 						else
@@ -1180,27 +1181,27 @@ namespace SVGDOM
 							currar.sweepFlag = false;
 						else
 							currar.sweepFlag = true;
-						currar.x = float.Parse(CommandsList[i+6]);
-						currar.y = float.Parse(CommandsList[i+7]);
+						currar.x = float.Parse(CommandsList[i+6], CultureInfo.InvariantCulture);
+						currar.y = float.Parse(CommandsList[i+7], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currar);
 						break;
 					}
 					case 'c':
 					{
 						CSVGPathSegCurvetoCubicRel currer = new CSVGPathSegCurvetoCubicRel();
-						currer.x1 = float.Parse(CommandsList[i+1]);
-						currer.y1 = float.Parse(CommandsList[i+2]);
-						currer.x2 = float.Parse(CommandsList[i+3]);
-						currer.y2 = float.Parse(CommandsList[i+4]);
-						currer.x = float.Parse(CommandsList[i+5]);
-						currer.y = float.Parse(CommandsList[i+6]);
+						currer.x1 = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
+						currer.y1 = float.Parse(CommandsList[i+2], CultureInfo.InvariantCulture);
+						currer.x2 = float.Parse(CommandsList[i+3], CultureInfo.InvariantCulture);
+						currer.y2 = float.Parse(CommandsList[i+4], CultureInfo.InvariantCulture);
+						currer.x = float.Parse(CommandsList[i+5], CultureInfo.InvariantCulture);
+						currer.y = float.Parse(CommandsList[i+6], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currer);
 						break;
 					}
 					case 'h': 
 					{
 						CSVGPathSegLinetoHorizontalRel currhr = new CSVGPathSegLinetoHorizontalRel();
-						currhr.x = float.Parse(CommandsList[i+1]);
+						currhr.x = float.Parse(CommandsList[i+1], CultureInfo.InvariantCulture);
 						pathSegList.appendItem(currhr);
 						break;
 					}
