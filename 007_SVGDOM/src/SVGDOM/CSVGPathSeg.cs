@@ -15,9 +15,9 @@ namespace SVGDOM
 
 			switch (strType[0]) 
 			{
-				// Close-path has only the upper-case 'Z' case, so a lower-case 'z' falls through
-				// to PATHSEG_UNKNOWN.
+				// Close-path accepts both the upper-case 'Z' and the lower-case 'z' letter.
 				case 'Z': return SVGPathSegType.PATHSEG_CLOSEPATH;
+				case 'z': return SVGPathSegType.PATHSEG_CLOSEPATH;
 				case 'M': return SVGPathSegType.PATHSEG_MOVETO_ABS;
 				case 'm': return SVGPathSegType.PATHSEG_MOVETO_REL;
 				case 'L': return SVGPathSegType.PATHSEG_LINETO_ABS;
