@@ -75,8 +75,8 @@ namespace SVGDOM
 			// increment.
 			for (int i=0; i < stl.Count-1; i++) 
 			{
-				float p1 = Convert.ToSingle( stl[i] );
-				float p3 = Convert.ToSingle( stl[i+1] );
+				float p1 = Convert.ToSingle( stl[i], System.Globalization.CultureInfo.InvariantCulture );
+				float p3 = Convert.ToSingle( stl[i+1], System.Globalization.CultureInfo.InvariantCulture );
 				p2[dest].X = p1;
 				p2[dest].Y = p3;
 				i++;
