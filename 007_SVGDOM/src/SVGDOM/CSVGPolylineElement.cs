@@ -7,6 +7,7 @@ using SVGDOM.Internal;
 using DOM;
 using System.Threading;
 using System.Collections.Specialized;
+using System.Globalization;
 namespace SVGDOM
 {
 	/// <summary>
@@ -82,10 +83,10 @@ namespace SVGDOM
 			// range.
 			for (int i = 0; i < sc.Count-1; i++)
 			{
-				// Convert.ToSingle follows the current culture and throws on a non-number; the
+				// Convert.ToSingle uses the invariant culture and throws on a non-number; the
 				// caller's catch turns that into SVGResult.Exception.
-				pts[pointCount].X = Convert.ToSingle(sc[i]);
-				pts[pointCount].Y = Convert.ToSingle(sc[i + 1]);
+				pts[pointCount].X = Convert.ToSingle(sc[i], CultureInfo.InvariantCulture);
+				pts[pointCount].Y = Convert.ToSingle(sc[i + 1], CultureInfo.InvariantCulture);
 				i++;
 
 				gp.AddLine(pts[pointCount].X ,
