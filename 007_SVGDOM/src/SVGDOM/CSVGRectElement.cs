@@ -165,6 +165,20 @@ namespace SVGDOM
 					_ry.animVal.value = Convert.ToSingle(attributeValue);  	 
 					break;    
 			} 
+            // The cached path is dropped so it is rebuilt from the changed values.
+            this.mutexPointInElem.WaitOne();
+            try
+            {
+                if (this._graphicspath != null)
+                {
+                    this._graphicspath.Dispose();
+                    this._graphicspath = null;
+                }
+            }
+            finally
+            {
+                this.mutexPointInElem.ReleaseMutex();
+            }
             // The bounding box tracks animated geometry after every change, whatever attribute
             // changed.
             this.SetBoundingBox();
