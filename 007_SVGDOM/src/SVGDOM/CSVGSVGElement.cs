@@ -323,14 +323,16 @@ namespace SVGDOM {
 
             ((CSVGDocument)OwnerDocument).dirtyElementList.Add(this);
 
+            Hashtable events = _timeOutEvents;
             timeoutEvent te;
-            foreach( DictionaryEntry valueEntry in _timeOutEvents)
+            foreach( object key in new ArrayList(events.Keys))
             {
-                te = (timeoutEvent) valueEntry.Value;
+                te = (timeoutEvent) events[key];
                 if (Environment.TickCount - te.startTime > te.timer_increment)
                 {
-                    FireStringEvent(this, te.function);
                     te.startTime = Environment.TickCount;
+                    events[key] = te;
+                    FireStringEvent(this, te.function);
                 }
             }
         }
