@@ -201,7 +201,7 @@ namespace SVGDOM {
             case "System.IO":
             case "System.Configuration.Assemblies":
             case "System.Diagnostics.SymbolStore":
-            case "Globalization":
+            case "System.Globalization":
             case "System.IO.IsolatedStorage":
             case "System.Reflection":
             case "System.Reflection.Cache":
@@ -396,7 +396,7 @@ namespace SVGDOM {
                             throw new FileNotFoundException();
                         }
                     } else {
-                        if (codeType == CodeType.None) {
+                        if (_type == null) {
                             if (data.ToUpper().EndsWith(".CS")) {
                                 codeType = CodeType.CSharp;
                             } else if (data.ToUpper().EndsWith(".JS")) {
