@@ -93,7 +93,7 @@ namespace SVGDOM {
                 time = time / _durationValue;
                 time -= (float)Math.Floor(time);
                 if (repeatCount.animVal != "indefinite" && repeatCount.animVal.Length != 0) {
-                    int intPart = Convert.ToInt32(repeatCount.animVal);
+                    int intPart = (int)Math.Floor(Convert.ToDouble(repeatCount.animVal, System.Globalization.CultureInfo.InvariantCulture));
                     if (intPart < _iterationCount) {
                         return false;
                     }
