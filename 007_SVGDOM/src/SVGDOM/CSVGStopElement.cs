@@ -1,6 +1,7 @@
 namespace SVGDOM {
     using System;
     using System.Drawing.Drawing2D;
+    using System.Globalization;
     using System.Runtime.InteropServices;
     using System.Xml;
 
@@ -35,10 +36,10 @@ namespace SVGDOM {
                 switch (attrName) {
                 case "offset":
                     if (attrValue.IndexOf('%') != -1) {
-                        _offset.baseVal = Convert.ToSingle(attrValue.Replace("%", ""));
+                        _offset.baseVal = Convert.ToSingle(attrValue.Replace("%", ""), CultureInfo.InvariantCulture);
                         _offset.baseVal /= 100.0F;
                     } else {
-                        _offset.baseVal = Convert.ToSingle(attrValue);
+                        _offset.baseVal = Convert.ToSingle(attrValue, CultureInfo.InvariantCulture);
                     }
                     _offset.animVal = _offset.baseVal;
                     break;
@@ -59,10 +60,10 @@ namespace SVGDOM {
                 switch (attributeName) {
                 case "offset":
                     if (attributeValue.IndexOf('%') != -1) {
-                        _offset.animVal = Convert.ToSingle(attributeValue.Replace("%", ""));
+                        _offset.animVal = Convert.ToSingle(attributeValue.Replace("%", ""), CultureInfo.InvariantCulture);
                         _offset.animVal /= 100F;
                     } else {
-                        _offset.animVal = Convert.ToSingle(attributeValue);
+                        _offset.animVal = Convert.ToSingle(attributeValue, CultureInfo.InvariantCulture);
                     }
                     break;
 
