@@ -225,7 +225,7 @@ namespace SVGDOM
 					{
 						bool bHasFoundStyle = LoadValues(attrName, attrValue, ref _cssPropertyBitFlag, _cssPropertyHashTable);
 
-						if(!bHasFoundStyle)return base.LoadSVGElementFromXMLNode(attrName, attrValue);
+						if(!bHasFoundStyle || CSSProperyTypeFromString(attrName) == cssPropertyType.CSS_PROPERTY_UNSPECIFIED)return base.LoadSVGElementFromXMLNode(attrName, attrValue);
 						
 						break;
 					}
@@ -270,8 +270,8 @@ namespace SVGDOM
 
 		/// <summary>
 		/// Maps one CSS name and value into the given table and flag. Returns false only for a
-		/// recognised name with no case below; unrecognised names return true, so callers treat
-		/// them as handled here.
+		/// recognised name with no case below; unrecognised names return true as well, so
+		/// LoadSVGElementFromXMLNode checks the name itself before treating it as handled.
 		/// </summary>
 		protected bool LoadValues(string attributeName, string attributeValue, ref ulong propertyBitFlag, Hashtable hashTable)
 		{
@@ -558,6 +558,7 @@ namespace SVGDOM
 				_bFillUsesCurrentColor = true;
 				return Color.Empty;
 			}
+			_bFillUsesCurrentColor = false;
 			if (fillString.Length==0)
 			{
 				return Color.Empty;
