@@ -4,6 +4,7 @@ using System.Xml;
 using System.Collections.Specialized;
 using System.Drawing.Drawing2D;
 using System.Drawing;
+using System.Globalization;
 namespace SVGDOM
 {
     /// <summary>
@@ -235,12 +236,12 @@ namespace SVGDOM
                         case SVGTransformType.SVG_TRANSFORM_MATRIX:
                             {
                                 CSVGMatrix csvgMatrix = new CSVGMatrix(
-                                    Convert.ToSingle(strColl[0]),
-                                    Convert.ToSingle(strColl[1]),
-                                    Convert.ToSingle(strColl[2]),
-                                    Convert.ToSingle(strColl[3]),
-                                    Convert.ToSingle(strColl[4]),
-                                    Convert.ToSingle(strColl[5]));
+                                    Convert.ToSingle(strColl[0], CultureInfo.InvariantCulture),
+                                    Convert.ToSingle(strColl[1], CultureInfo.InvariantCulture),
+                                    Convert.ToSingle(strColl[2], CultureInfo.InvariantCulture),
+                                    Convert.ToSingle(strColl[3], CultureInfo.InvariantCulture),
+                                    Convert.ToSingle(strColl[4], CultureInfo.InvariantCulture),
+                                    Convert.ToSingle(strColl[5], CultureInfo.InvariantCulture));
                                 // The count was already checked as exactly 6, so this cannot be
                                 // reached.
                                 if (strColl.Count > 6)
@@ -252,22 +253,22 @@ namespace SVGDOM
                             break;
                         case SVGTransformType.SVG_TRANSFORM_TRANSLATE:
                             {
-                                float x = Convert.ToSingle(strColl[0]);
+                                float x = Convert.ToSingle(strColl[0], CultureInfo.InvariantCulture);
                                 float y = 0;
                                 // A single argument means no vertical shift, so translate(5) is
                                 // (5, 0).
-                                if (strColl.Count == 2) y = Convert.ToSingle(strColl[1]);
+                                if (strColl.Count == 2) y = Convert.ToSingle(strColl[1], CultureInfo.InvariantCulture);
                                 else if (strColl.Count > 2) return SVGResult.BadSVG;
                                 transform.setTranslate(x, y);
                             }
                             break;
                         case SVGTransformType.SVG_TRANSFORM_SCALE:
                             {
-                                float x = Convert.ToSingle(strColl[0]);
+                                float x = Convert.ToSingle(strColl[0], CultureInfo.InvariantCulture);
                                 float y = 0;
                                 if (strColl.Count == 2)
                                 {
-                                    y = Convert.ToSingle(strColl[1]);
+                                    y = Convert.ToSingle(strColl[1], CultureInfo.InvariantCulture);
                                 }
                                 else
                                 {
@@ -281,17 +282,17 @@ namespace SVGDOM
                             break;
                         case SVGTransformType.SVG_TRANSFORM_ROTATE:
                             {
-                                float angle = Convert.ToSingle(strColl[0]);
+                                float angle = Convert.ToSingle(strColl[0], CultureInfo.InvariantCulture);
                                 float cx = 0; float cy = 0;
                                 // With two arguments only cx is read, and cy stays 0.
                                 if (strColl.Count > 1)
                                 {
-                                    cx = Convert.ToSingle(strColl[1]);
+                                    cx = Convert.ToSingle(strColl[1], CultureInfo.InvariantCulture);
                                 }
 
                                 if (strColl.Count == 3)
                                 {
-                                    cy = Convert.ToSingle(strColl[2]);
+                                    cy = Convert.ToSingle(strColl[2], CultureInfo.InvariantCulture);
                                 }
                                 if (strColl.Count > 3) return SVGResult.BadSVG;
                                 transform.setRotate(angle, cx, cy);
@@ -301,12 +302,12 @@ namespace SVGDOM
                             if (strColl.Count > 6)
                                 return SVGResult.BadSVG;
                             // Only the first argument is used as the skew angle.
-                            transform.setSkewX(Convert.ToSingle(strColl[0]));
+                            transform.setSkewX(Convert.ToSingle(strColl[0], CultureInfo.InvariantCulture));
                             break;
                         case SVGTransformType.SVG_TRANSFORM_SKEWY:
                             if (strColl.Count > 6)
                                 return SVGResult.BadSVG;
-                            transform.setSkewY(Convert.ToSingle(strColl[0]));
+                            transform.setSkewY(Convert.ToSingle(strColl[0], CultureInfo.InvariantCulture));
                             break;
                         default:
                             enResult = SVGResult.BadSVG;
