@@ -191,6 +191,7 @@ namespace SVGDOM
         public override bool PointInElement(PointF pt)
         {
             pt = TransformPoint(pt);
+            pt = new PointF(pt.X - this.x.animVal.value, pt.Y - this.y.animVal.value);
 
             if (this._animatedInstanceRoot != null)
             {
