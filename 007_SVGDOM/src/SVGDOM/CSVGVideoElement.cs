@@ -149,6 +149,13 @@ namespace SVGDOM
             }
 
 
+            DocumentChanging();
+            if (this._videoWindow != null)
+            {
+                this._videoWindow.Dispose();
+                this._videoWindow = null;
+            }
+
             if (System.IO.File.Exists(this._href.animVal))
             {
                 this._videoWindow = new Panel();
@@ -169,6 +176,7 @@ namespace SVGDOM
                 
             }
             IDocumentEvents ev = this.OwnerDocument as IDocumentEvents;
+            ev.DocumentChanging -= new DocumentChangingEventHandler(DocumentChanging);
             ev.DocumentChanging += new DocumentChangingEventHandler(DocumentChanging);
         }
 
