@@ -122,7 +122,7 @@ namespace SVGDOM
 				{
 					m1.Rotate(-180 + (float)Theta);
 				}
-				else if ((v2 < 0) && (v1 > 0))
+				else if ((v2 < 0) && (v1 >= 0))
 				{
 					m1.Rotate(180 + (float)Theta);
 				}
@@ -259,10 +259,15 @@ namespace SVGDOM
 						stops.Add(stop);
 				}
 
+				if (stops.Count == 0)
+				{
+					linearbrush.Dispose();
+					return null;
+				}
+
 				Color[] colors = new Color[stops.Count + 1];
 				float[] positions = new float[stops.Count + 1];
 
-				colors[stops.Count] = Color.Transparent;
 				positions[stops.Count] = 1;
 
 				ISvgQuickStylable style = element as ISvgQuickStylable;
@@ -296,6 +301,8 @@ namespace SVGDOM
 						positions[i] = stop.offset.animVal;
 					i++;
 				}
+
+				colors[stops.Count] = colors[stops.Count - 1];
 
 				//release stops 
 				stops.Clear();
@@ -571,10 +578,10 @@ namespace SVGDOM
 
 				if ((ptw == 0) && (ptx == 0) && (pth == 0) && (pty == 0))
 					return null;
-				if ((ptx > ptw) || (pty > pth))
+				if ((ptw <= 0) || (pth <= 0))
 					return null;
 								
-				Bitmap bm = new Bitmap(ptw - ptx, pth - pty);
+				Bitmap bm = new Bitmap(ptw, pth);
 				Graphics g2 = Graphics.FromImage(bm);
 				g2.Clear(Color.Transparent);
 				if ((pat.viewBox != null) && (pat.viewBox.animVal.width != 0) && (pat.viewBox.animVal.height != 0))
@@ -896,7 +903,8 @@ namespace SVGDOM
 				if (penBrush != null)
 				{
 					Pen a = new Pen(penBrush,quickStyle.StrokeWidth);
-					penBrush.Dispose();
+					if (penBrush != ((CSVGSVGElement)this.OwnerSVGElement).currentBrush)
+						penBrush.Dispose();
 					return a;
 				}
 			}
