@@ -66,7 +66,7 @@ namespace SVGDOM
             XmlNode envElem =  this.ChildNodes[0].ChildNodes[0];
             XmlNode bodyElem = envElem.ChildNodes[0];
 
-			foreach (XmlNode n in bodyElem.ChildNodes)
+			foreach (XmlNode n in bodyElem.ChildNodes[0].ChildNodes)
             {
                 string nStr = n.InnerText;
                 int iCurly = nStr.IndexOf('.');
