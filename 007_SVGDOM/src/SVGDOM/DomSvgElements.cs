@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Specialized;
+using System.Globalization;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
@@ -48,27 +49,27 @@ namespace SVGDOM
 				string str = propertyName;
 				if (str != null)
 				{
-					if (str == "x")
+					if (str == "x" && this._x != null)
 					{
 						// The x, y, width and height fields stay null until their attribute is
-						// loaded, so querying one that was never set throws.
+						// loaded, so one that was never set is not reported.
 						propertyValue = this._x.animVal.value.ToString();
 						flag = true;
 						return flag;
 					}
-					else if (str == "y")
+					else if (str == "y" && this._y != null)
 					{
 						propertyValue = this._y.animVal.value.ToString();
 						flag = true;
 						return flag;
 					}
-					else if (str == "width")
+					else if (str == "width" && this._width != null)
 					{
 						propertyValue = this._width.animVal.value.ToString();
 						flag = true;
 						return flag;
 					}
-					else if (str == "height")
+					else if (str == "height" && this._height != null)
 					{
 						propertyValue = this._height.animVal.value.ToString();
 						flag = true;
@@ -137,10 +138,10 @@ namespace SVGDOM
 						// count leaves the previous values unchanged and still reports OK.
 						if (strs.Count == 4)
 						{
-							this._viewBox.baseVal.x = Convert.ToSingle(strs[0]);
-							this._viewBox.baseVal.y = Convert.ToSingle(strs[1]);
-							this._viewBox.baseVal.width = Convert.ToSingle(strs[2]);
-							this._viewBox.baseVal.height = Convert.ToSingle(strs[3]);
+							this._viewBox.baseVal.x = Convert.ToSingle(strs[0], CultureInfo.InvariantCulture);
+							this._viewBox.baseVal.y = Convert.ToSingle(strs[1], CultureInfo.InvariantCulture);
+							this._viewBox.baseVal.width = Convert.ToSingle(strs[2], CultureInfo.InvariantCulture);
+							this._viewBox.baseVal.height = Convert.ToSingle(strs[3], CultureInfo.InvariantCulture);
 						}
 						return SVGResult.OK;
 					}
@@ -167,18 +168,26 @@ namespace SVGDOM
 				{
 					// Animated values are parsed as plain numbers here; unit suffixes such as "px"
 					// make Convert.ToSingle throw.
+					if (this._x == null)
+						this._x = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_X);
 					this._x.animVal.value = Convert.ToSingle(attributeValue);
 				}
 				else if (str == "y")
 				{
+					if (this._y == null)
+						this._y = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_Y);
 					this._y.animVal.value = Convert.ToSingle(attributeValue);
 				}
 				else if (str == "width")
 				{
+					if (this._width == null)
+						this._width = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_X);
 					this._width.animVal.value = Convert.ToSingle(attributeValue);
 				}
 				else if (str == "height")
 				{
+					if (this._height == null)
+						this._height = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_Y);
 					this._height.animVal.value = Convert.ToSingle(attributeValue);
 				}
 			}
@@ -204,12 +213,6 @@ namespace SVGDOM
 				viewBox.Y = this.viewBox.animVal.y;
 				viewBox.Width = this.viewBox.animVal.width;
 				viewBox.Height = this.viewBox.animVal.height;
-				// Shifts content so the viewBox origin lands on the drawing origin. Example:
-				// viewBox x=10, y=5 translates by (-10, -5).
-				if (viewBox.X != 0f || viewBox.Y != 0f)
-				{
-					g.TranslateTransform(viewBox.X * -1, viewBox.Y * -1);
-				}
 				// Only a positive viewBox size is used for scaling; zero or negative sizes would
 				// divide by zero or flip the drawing.
 				if (viewBox.Width > 0 && viewBox.Height > 0)
@@ -232,6 +235,12 @@ namespace SVGDOM
 							g.ScaleTransform(sy, sy);
 						}
 					}
+				}
+				// Shifts content so the viewBox origin lands on the drawing origin. Example:
+				// viewBox x=10, y=5 translates by (-10, -5).
+				if (viewBox.X != 0f || viewBox.Y != 0f)
+				{
+					g.TranslateTransform(viewBox.X * -1, viewBox.Y * -1);
 				}
 				this.Draw(this, g);
 				g.Restore(gState);
