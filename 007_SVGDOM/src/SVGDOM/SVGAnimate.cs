@@ -863,18 +863,18 @@ namespace SVGDOM
 				// 0 10 20 5" gives two points.
 				this._floatValues = new PointF[stringCollection.Count / 2];
 				int num = 0;
-				for (int i = 0; i < stringCollection.Count; i++, i++)
+				for (int i = 0; i + 1 < stringCollection.Count; i++, i++)
 				{
 					this._floatValues[num].X = System.Convert.ToSingle(stringCollection[i]);
 					this._floatValues[num].Y = System.Convert.ToSingle(stringCollection[i + 1]);
 					num++;
 				}
 			}
-			if (base.HasAttribute("keyTimes"))
+			if (base.HasAttribute("keyTimes") && this._floatValues != null)
 			{
 				// Key times are spread evenly at j/n, so four points give 0, 0.25, 0.5 and 0.75;
-				// the attribute's own contents are not read. _floatValues must already be set by a
-				// path or values list here.
+				// the attribute's own contents are not read. They are only set when a path or
+				// values list has set _floatValues.
 				for (int j = 0; j < this._floatValues.Length; j++)
 				{
 					this._keyTimeList.Add((float)j / this._floatValues.Length);
@@ -907,7 +907,7 @@ namespace SVGDOM
 			float num4 = num3;
 			if (this.repeatCount.animVal != "indefinite" && this.repeatCount.animVal.Length != 0)
 			{
-				int num5 = System.Convert.ToInt32(this.repeatCount.animVal);
+				int num5 = (int)Math.Floor(System.Convert.ToDouble(this.repeatCount.animVal, System.Globalization.CultureInfo.InvariantCulture));
 				// When repeatCount is reached, an event-started animation stops and resets its
 				// counters so that it can be started again.
 				if (num5 == this._iterationCount || num5 < this._iterationCount)
