@@ -540,14 +540,16 @@ namespace SVGDOM {
 				}			
 				int i = uri.LastIndexOf('/');
 				string tempPath = Path.GetFullPath(Path.GetTempPath());
-				string cachePath = Path.GetFullPath(tempPath+uri.Substring(i+1));
+				string uriHash = BitConverter.ToString(SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(uri))).Replace("-", "");
+				string cachePath = Path.GetFullPath(tempPath+uriHash+"_"+uri.Substring(i+1));
 				if (!cachePath.StartsWith(tempPath, StringComparison.OrdinalIgnoreCase))
 					return "";
 				uri = cachePath;
 				if (!File.Exists(uri)) {
-					WebResponse webResponse = webRequest.GetResponse();
-					Stream responseStream = webResponse.GetResponseStream();
+					using (WebResponse webResponse = webRequest.GetResponse())
+					using (Stream responseStream = webResponse.GetResponseStream()) {
 					FileStream outputStream = new FileStream(uri, FileMode.Create);
+					try {
 					byte []outputBuffer = new byte[1024];
 					int size = responseStream.Read(outputBuffer, 0, 1024);
 					while (size>0) {
@@ -555,8 +557,14 @@ namespace SVGDOM {
 						size = responseStream.Read(outputBuffer, 0, 1024);
 					}
 					outputStream.Close();
+					} catch {
+						outputStream.Close();
+						File.Delete(uri);
+						throw;
+					}
 					responseStream.Close();
 					webResponse.Close();
+					}
 				}
 				return uri;
 			} catch(Exception) {
