@@ -96,9 +96,10 @@ namespace SVGVIEW
 
 			((CSVGSVGElement)(_doc.rootElement)).OnDraw(g);					
 
-			// The stream is left open and its position is not reset. The bitmap and graphics are
-			// not disposed here.
+			// The stream is left open and its position is not reset.
 			img.Save(streamOut, format);
+			g.Dispose();
+			img.Dispose();
 			return true;
 		}
 
@@ -169,6 +170,8 @@ namespace SVGVIEW
 			((CSVGSVGElement)(_doc.rootElement)).OnDraw(g);					
 
 			img.Save(stream, format);
+			g.Dispose();
+			img.Dispose();
 			return true;
 		}
 
