@@ -121,6 +121,8 @@ namespace SVGVIEW
 			// the new one.
 			ResetBitmapCache();
 			SetUICultureToDecimal();
+			try
+			{
 
             SVGDOM.SVG SVGlib = new SVGDOM.SVG();
             _SVGDoc = SVGlib.CreateSVGDocument(96f,width,height) as SVGDOM.CSVGDocument;
@@ -162,7 +164,11 @@ namespace SVGVIEW
             name.Height = height;
             _SVGDraw._SVGControl = name;
 
-			SetUICultureToDefault();
+			}
+			finally
+			{
+				SetUICultureToDefault();
+			}
 			_loaded = true;
             return true;
         }
@@ -181,6 +187,8 @@ namespace SVGVIEW
 			_height = height;
 			ResetBitmapCache();
 			SetUICultureToDecimal();
+			try
+			{
 
             SVGDOM.SVG SVGlib = new SVGDOM.SVG();
             _SVGDoc = SVGlib.CreateSVGDocument(96f,width,height) as SVGDOM.CSVGDocument;
@@ -214,7 +222,11 @@ namespace SVGVIEW
             name.Height = height;
             _SVGDraw._SVGControl = name;
 
-			SetUICultureToDefault();
+			}
+			finally
+			{
+				SetUICultureToDefault();
+			}
 			_loaded = true;
             return true;
         }
