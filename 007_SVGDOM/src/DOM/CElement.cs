@@ -213,7 +213,7 @@ namespace DOM
 
 		public DOM.INodeList getElementsByTagName(string name)
 		{
-			return this.GetElementsByTagName(name) as INodeList;
+			return new CNodeList(this.GetElementsByTagName(name));
 		}
 
 		public DOM.INodeList getElementsByTagNameNS(string namespaceURI, string localName)

@@ -228,7 +228,7 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public bool hasAttributes()
 		{
-			return Attributes.Count > 0;
+			return Attributes != null && Attributes.Count > 0;
 		} 
 		/// <summary>
 		/// DOM method
@@ -556,7 +556,7 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public bool hasAttributes()
 		{
-			return Attributes.Count > 0;
+			return Attributes != null && Attributes.Count > 0;
 		} 
 
 		/// <summary>
