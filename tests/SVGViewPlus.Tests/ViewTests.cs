@@ -166,4 +166,22 @@ public class ViewTests
             Assert.True(LiveView.WaitFor(() => !IsRed(live.Pixel(110, 50))), "the removal was not painted");
         }
     }
+
+    [Fact]
+    public void TheDocumentIsWalkedThroughTheDomInterfaces()
+    {
+        using (LiveView live = new LiveView(Square + "text"))
+        {
+            object[] seen = live.Run(() =>
+            {
+                ISvgDocument doc = live.View.SVGDocument;
+                INode svg = doc.childNodes.item(0);
+                return new object[] { doc.hasAttributes(), doc.getElementsByTagName("rect").length,
+                    doc.rootElement.getElementsByTagName("rect").length, doc.rootElement.lastChild.hasAttributes(),
+                    svg.nodeName, svg.parentNode.parentNode, svg.lastChild.nextSibling, svg.firstChild.previousSibling };
+            });
+            // The text node has no attributes, and walking off the tree gives null.
+            Assert.Equal(new object[] { false, 1ul, 1ul, false, "svg", null, null, null }, seen);
+        }
+    }
 }
