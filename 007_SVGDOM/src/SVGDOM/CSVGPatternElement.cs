@@ -145,16 +145,16 @@ namespace SVGDOM
 				case "x":
 					// Writes only the animated value, so the next Reset puts the base value back.
 					// Throws if the attribute was never loaded.
-					_x.animVal.value = Convert.ToSingle(attributeValue);
+					_x.animVal.valueAsString = attributeValue;
 					break;
 				case "y":
-					_y.animVal.value = Convert.ToSingle(attributeValue);
+					_y.animVal.valueAsString = attributeValue;
 					break;
 				case "width":
-					_width.animVal.value = Convert.ToSingle(attributeValue);
+					_width.animVal.valueAsString = attributeValue;
 					break;
 				case "height":
-					_height.animVal.value = Convert.ToSingle(attributeValue);
+					_height.animVal.valueAsString = attributeValue;
 					break;
 				case "viewBox":
 					stl = CSVGParse.StringListFromString(attributeValue);

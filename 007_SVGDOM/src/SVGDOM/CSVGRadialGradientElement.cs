@@ -115,8 +115,8 @@ namespace SVGDOM
 
 
 		/// <summary>
-		/// Animated values are read as plain numbers, so a "%" value here throws from
-		/// Convert.ToSingle instead of being scaled.
+		/// Animated values are read as on load: lengths through the length parser, percentages as
+		/// fractions.
 		/// </summary>
 		internal override bool LoadValueOnNodeChange(string attributeName, string attributeValue)
 		{
@@ -124,19 +124,34 @@ namespace SVGDOM
 			switch (attributeName) 	 
 			{ 	 
 				case "cx" :    
-					_cx.animVal.value = Convert.ToSingle(attributeValue);  	 
+					if(attributeValue.IndexOf('%') ==-1)
+						_cx.animVal.valueAsString = attributeValue;
+					else
+						_cx.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
 					break;    
 				case "cy" :    
-					_cy.animVal.value = Convert.ToSingle(attributeValue);  	 
+					if(attributeValue.IndexOf('%') ==-1)
+						_cy.animVal.valueAsString = attributeValue;
+					else
+						_cy.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
 					break;    
 				case "fx" :    
-					_fx.animVal.value = Convert.ToSingle(attributeValue);  	 
+					if(attributeValue.IndexOf('%') ==-1)
+						_fx.animVal.valueAsString = attributeValue;
+					else
+						_fx.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
 					break;    
 				case "fy" :    
-					_fy.animVal.value = Convert.ToSingle(attributeValue);  	 
+					if(attributeValue.IndexOf('%') ==-1)
+						_fy.animVal.valueAsString = attributeValue;
+					else
+						_fy.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
 					break;    
 				case "r" :    
-					_r.animVal.value = Convert.ToSingle(attributeValue);  	 
+					if(attributeValue.IndexOf('%') ==-1)
+						_r.animVal.valueAsString = attributeValue;
+					else
+						_r.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
 					break;    
 					
 			} 	

@@ -147,22 +147,22 @@ namespace SVGDOM
 			switch (attributeName) 	 
 			{ 	 
 				case "x" :    
-					_x.animVal.value = Convert.ToSingle(attributeValue);  	 
+					_x.animVal.valueAsString = attributeValue;
 					break;    
 				case "y" :    
-					_y.animVal.value = Convert.ToSingle(attributeValue);  	 
+					_y.animVal.valueAsString = attributeValue;
 					break;    
 				case "width" :    
-					_width.animVal.value = Convert.ToSingle(attributeValue);  	 
+					_width.animVal.valueAsString = attributeValue;
 					break;    
 				case "height" :    
-					_height.animVal.value = Convert.ToSingle(attributeValue);  	 
+					_height.animVal.valueAsString = attributeValue;
 					break;    
 				case "rx" :    
-					_rx.animVal.value = Convert.ToSingle(attributeValue);  	 
+					_rx.animVal.valueAsString = attributeValue;
 					break;    
 				case "ry" :    
-					_ry.animVal.value = Convert.ToSingle(attributeValue);  	 
+					_ry.animVal.valueAsString = attributeValue;
 					break;    
 			} 
             // The cached path is dropped so it is rebuilt from the changed values.

@@ -166,29 +166,29 @@ namespace SVGDOM
 			{
 				if (str == "x")
 				{
-					// Animated values are parsed as plain numbers here; unit suffixes such as "px"
-					// make Convert.ToSingle throw.
+					// Animated values are parsed as lengths, as on load, so unit suffixes such as
+					// "px" are taken.
 					if (this._x == null)
 						this._x = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_X);
-					this._x.animVal.value = Convert.ToSingle(attributeValue);
+					this._x.animVal.valueAsString = attributeValue;
 				}
 				else if (str == "y")
 				{
 					if (this._y == null)
 						this._y = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_Y);
-					this._y.animVal.value = Convert.ToSingle(attributeValue);
+					this._y.animVal.valueAsString = attributeValue;
 				}
 				else if (str == "width")
 				{
 					if (this._width == null)
 						this._width = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_X);
-					this._width.animVal.value = Convert.ToSingle(attributeValue);
+					this._width.animVal.valueAsString = attributeValue;
 				}
 				else if (str == "height")
 				{
 					if (this._height == null)
 						this._height = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_Y);
-					this._height.animVal.value = Convert.ToSingle(attributeValue);
+					this._height.animVal.valueAsString = attributeValue;
 				}
 			}
 			return true;
