@@ -35,8 +35,8 @@ namespace SVGDOM
 			get
 			{
 			
-				// The path is built only once; Reset disposes it so the next read rebuilds it from
-				// the current animated points.
+				// The path is built only once; Reset or a points change disposes it so the next read
+				// rebuilds it from the current animated points.
 				mutexPointInElem.WaitOne();
 				try
 				{
@@ -125,6 +125,11 @@ namespace SVGDOM
 				if (name == "points") 
 				{
 					LoadPointValues(attributeValue);
+					if (_graphicspath != null)
+					{
+						_graphicspath.Dispose();
+						_graphicspath = null;
+					}
 				}
 			}
 			return true;

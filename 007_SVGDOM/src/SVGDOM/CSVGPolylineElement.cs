@@ -137,6 +137,11 @@ namespace SVGDOM
 			{ 	 
 				case "points" :    
 					this.LoadPointValues(attributeValue, _animatedPoints);  	 
+					if (this._graphicspath != null)
+					{
+						this._graphicspath.Dispose();
+						this._graphicspath = null;
+					}
 					break;    
 			}   
 			return true; 	 
