@@ -31,9 +31,29 @@ public class RenderTests
     [InlineData("<g transform='translate(50,20) scale(2)'><rect width='10' height='10' fill='red'/></g>", 65, 35, 5, 5)]
     [InlineData("<rect width='10' height='10' fill='red' transform='scale(2) translate(40,10)'/>", 90, 30, 55, 25)]
     [InlineData("<rect width='100' height='20' fill='red' transform='rotate(90 50 50)'/>", 95, 50, 50, 5)]
+    [InlineData("<g transform='scale(100)'><path d='M0 0 H.5 V1 H0 Z' fill='red'/></g>", 25, 50, 75, 50)]
+    [InlineData("<marker id='m'><rect width='4' height='4' fill='blue'/></marker><path d='M10 10' stroke='red' marker-start='url(#m)' marker-end='url(#m)'/>" +
+        "<rect x='50' y='50' width='40' height='40' fill='red'/>", 70, 70, 30, 30)]
     public void ShapeIsPaintedInsideAndNotOutside(string body, int inX, int inY, int outX, int outY)
     {
         using (Bitmap bmp = Render(body))
+        {
+            AssertColor(Color.Red, bmp.GetPixel(inX, inY));
+            AssertColor(Color.White, bmp.GetPixel(outX, outY));
+        }
+    }
+
+    // A red image 20 wide and 10 high, drawn into a box 100 wide and 30 high.
+    [Theory]
+    [InlineData("none", 90, 15, 50, 50)]
+    [InlineData("xMinYMin meet", 40, 15, 70, 15)]
+    [InlineData("xMidYMid meet", 25, 15, 10, 15)]
+    [InlineData("xMaxYMax meet", 50, 15, 30, 15)]
+    public void ImageIsFittedAsPreserveAspectRatioSays(string preserve, int inX, int inY, int outX, int outY)
+    {
+        using (Bitmap bmp = Render("<image x='0' y='0' width='100' height='30' preserveAspectRatio='" + preserve + "' " +
+            "xlink:href='data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAABQAAAAKCAIAAAA7N+mxAAAAFUlEQVR4nGP4z8BANiJf56jmEaMZADFExzl02osRAAAAAElFTkSuQmCC' " +
+            "xmlns:xlink='http://www.w3.org/1999/xlink'/>"))
         {
             AssertColor(Color.Red, bmp.GetPixel(inX, inY));
             AssertColor(Color.White, bmp.GetPixel(outX, outY));

@@ -184,4 +184,29 @@ public class ViewTests
             Assert.Equal(new object[] { false, 1ul, 1ul, false, "svg", null, null, null }, seen);
         }
     }
+
+    [Fact]
+    public void AChangedLengthWithAUnitReshapesTheClipPathThatUsesIt()
+    {
+        using (LiveView live = new LiveView("<clipPath id='c'><ellipse id='e' cx='50' cy='50' rx='25' ry='25'/></clipPath>" +
+            "<g clip-path='url(#c)'><rect width='200' height='200' fill='red'/></g>"))
+        {
+            Assert.True(LiveView.WaitFor(() => IsRed(live.Pixel(50, 50)) && !IsRed(live.Pixel(90, 50))), "the clip was not painted");
+            live.Run(() => live.View.SVGDocument.getElementById("e").setAttribute("rx", "45px"));
+            Assert.True(LiveView.WaitFor(() => IsRed(live.Pixel(90, 50))), "the clip did not follow the change");
+        }
+    }
+
+    [Fact]
+    public void AHorizontalLineAndAUseMovedByXAreHitWhereTheyArePainted()
+    {
+        using (LiveView live = new LiveView("<line id='l' x1='10' y1='20' x2='90' y2='20' stroke='red' stroke-width='4'/>" +
+            "<defs><rect id='r' width='20' height='20' fill='red'/></defs><use id='u' xlink:href='#r' x='100' y='100'/>",
+            "xmlns:xlink='http://www.w3.org/1999/xlink' width='200' height='200'"))
+        {
+            Assert.Equal("l", live.Run(() => live.View.NodeAt(new PointF(50, 21)))?.GetAttribute("id"));
+            Assert.Equal("u", live.Run(() => live.View.NodeAt(new PointF(110, 110)))?.GetAttribute("id"));
+            Assert.Null(live.Run(() => live.View.NodeAt(new PointF(10, 10))));
+        }
+    }
 }
