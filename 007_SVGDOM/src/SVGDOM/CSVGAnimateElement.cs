@@ -392,11 +392,11 @@ namespace SVGDOM
                     // An empty from or to attribute leaves the previously stored numeric value as
                     // it was.
                     if ((attributeValue.Length > 0) && (_isAnimateColor == false) && (_isAnimatePointF == false))
-                        this._fromValue = Convert.ToSingle(from.animVal);
+                        this._fromValue = Convert.ToSingle(from.animVal, System.Globalization.CultureInfo.InvariantCulture);
                     break;
                 case "to":
                     if ((attributeValue.Length > 0) && (_isAnimateColor == false) && (_isAnimatePointF == false))
-                        this._toValue = Convert.ToSingle(to.animVal);
+                        this._toValue = Convert.ToSingle(to.animVal, System.Globalization.CultureInfo.InvariantCulture);
                     break;
             }
             return true;
@@ -424,7 +424,7 @@ namespace SVGDOM
             // colour. The colour branch is reached whenever from is non-empty and the type is
             // neither float nor point list.
             if ((from.animVal.Length > 0) && (_isAnimateColor == false) && (_isAnimatePointF==false))
-                _fromValue = Convert.ToSingle(from.animVal);
+                _fromValue = Convert.ToSingle(from.animVal, System.Globalization.CultureInfo.InvariantCulture);
             else if (_isAnimatePointF == true)
             {
                 _motionType = animateMotionType.ANIMATE_MOTION_VALUES;
@@ -436,8 +436,8 @@ namespace SVGDOM
                 int counter2 = 0;
                 for (int counter = 0; counter < motionpoints.Count - 1; counter++)
                 {
-                    this._fromValues[counter2].X = Convert.ToSingle(motionpoints[counter]);
-                    this._fromValues[counter2].Y = Convert.ToSingle(motionpoints[counter + 1]);
+                    this._fromValues[counter2].X = Convert.ToSingle(motionpoints[counter], System.Globalization.CultureInfo.InvariantCulture);
+                    this._fromValues[counter2].Y = Convert.ToSingle(motionpoints[counter + 1], System.Globalization.CultureInfo.InvariantCulture);
                     counter++;
                     counter2++;
                 }
@@ -448,8 +448,8 @@ namespace SVGDOM
                 counter2 = 0;
                 for (int counter = 0; counter < motionpoints.Count - 1; counter++)
                 {
-                    this._toValues[counter2].X = Convert.ToSingle(motionpoints[counter]);
-                    this._toValues[counter2].Y = Convert.ToSingle(motionpoints[counter + 1]);
+                    this._toValues[counter2].X = Convert.ToSingle(motionpoints[counter], System.Globalization.CultureInfo.InvariantCulture);
+                    this._toValues[counter2].Y = Convert.ToSingle(motionpoints[counter + 1], System.Globalization.CultureInfo.InvariantCulture);
                     counter++;
                     counter2++;
                 }
@@ -470,7 +470,7 @@ namespace SVGDOM
             if (_isAnimatePointF == false)
             {
                 if ((to.animVal.Length > 0) && (_isAnimateColor == false))
-                    this._toValue = Convert.ToSingle(to.animVal);
+                    this._toValue = Convert.ToSingle(to.animVal, System.Globalization.CultureInfo.InvariantCulture);
                 else if (to.animVal.Length > 0)
                 {
                     Color c = MiscGraphics.ColorFromString(to.animVal,1.0f);
@@ -532,7 +532,7 @@ namespace SVGDOM
                     int vcount2 = 0;
                     for (int vcount = 0; vcount < vals.Count; vcount++)
                     {
-                        _Values[vcount2] = new PointF(Convert.ToSingle(vals[vcount]),Convert.ToSingle(vals[vcount+1]));
+                        _Values[vcount2] = new PointF(Convert.ToSingle(vals[vcount], System.Globalization.CultureInfo.InvariantCulture),Convert.ToSingle(vals[vcount+1], System.Globalization.CultureInfo.InvariantCulture));
                         vcount++;
                         vcount2++;
                     }
@@ -560,7 +560,7 @@ namespace SVGDOM
                 this._keyTimeList = new ArrayList();
                 StringCollection keys = CSVGParse.StringListFromString(keyTimes.Value);
                 for (int counter = 0; counter < _Values.Length; counter++)
-                    this._keyTimeList.Add(Convert.ToSingle(keys[counter]));
+                    this._keyTimeList.Add(Convert.ToSingle(keys[counter], System.Globalization.CultureInfo.InvariantCulture));
             }
 
         }
@@ -736,7 +736,7 @@ namespace SVGDOM
                     ((CSVGPathElement)targetElement).CacheGraphicsPath(true);
                 }
                 else
-                    ((CSVGElement)targetElement).LoadValueOnNodeChange(this.attributeName.animVal, _newValue.ToString());
+                    ((CSVGElement)targetElement).LoadValueOnNodeChange(this.attributeName.animVal, Convert.ToString(_newValue, System.Globalization.CultureInfo.InvariantCulture));
             }
             else if (_isAnimatePointF == false)
             {
@@ -839,9 +839,9 @@ namespace SVGDOM
                             for (int counter = 0; counter < this._fromValues.Length; counter++)
                             {
                                 tempStr = tempStr +
-                                Convert.ToString(_fromValues[counter].X+((_toValues[counter].X-_fromValues[counter].X) * percentDone)) +
+                                Convert.ToString(_fromValues[counter].X+((_toValues[counter].X-_fromValues[counter].X) * percentDone), System.Globalization.CultureInfo.InvariantCulture) +
                                    " " +
-                                   Convert.ToString(_fromValues[counter].Y + ((_toValues[counter].Y - _fromValues[counter].Y) * percentDone)) +
+                                   Convert.ToString(_fromValues[counter].Y + ((_toValues[counter].Y - _fromValues[counter].Y) * percentDone), System.Globalization.CultureInfo.InvariantCulture) +
                                    " ";
                             }
                             _newValue = tempStr;

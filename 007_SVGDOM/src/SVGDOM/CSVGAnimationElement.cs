@@ -370,10 +370,10 @@ namespace SVGDOM{
 							GraphicsPath gp = new GraphicsPath();
                             gp.AddBezier(
                                 0, 0,
-                                Convert.ToSingle(keyStrings[j]) * 100,
-                                Convert.ToSingle(keyStrings[j + 1]) * 100,
-                                Convert.ToSingle(keyStrings[j + 2]) * 100,
-                                Convert.ToSingle(keyStrings[j + 3]) * 100,
+                                Convert.ToSingle(keyStrings[j], System.Globalization.CultureInfo.InvariantCulture) * 100,
+                                Convert.ToSingle(keyStrings[j + 1], System.Globalization.CultureInfo.InvariantCulture) * 100,
+                                Convert.ToSingle(keyStrings[j + 2], System.Globalization.CultureInfo.InvariantCulture) * 100,
+                                Convert.ToSingle(keyStrings[j + 3], System.Globalization.CultureInfo.InvariantCulture) * 100,
                                 100, 100
                             );
 							gp.Flatten();
@@ -489,10 +489,10 @@ namespace SVGDOM{
 							GraphicsPath gp = new GraphicsPath();
 							gp.AddBezier(
 								0,0,
-								Convert.ToSingle(keyStrings[j]) * 100,
-								Convert.ToSingle(keyStrings[j + 1]) * 100,
-								Convert.ToSingle(keyStrings[j + 2]) * 100,
-								Convert.ToSingle(keyStrings[j + 3]) * 100,
+								Convert.ToSingle(keyStrings[j], System.Globalization.CultureInfo.InvariantCulture) * 100,
+								Convert.ToSingle(keyStrings[j + 1], System.Globalization.CultureInfo.InvariantCulture) * 100,
+								Convert.ToSingle(keyStrings[j + 2], System.Globalization.CultureInfo.InvariantCulture) * 100,
+								Convert.ToSingle(keyStrings[j + 3], System.Globalization.CultureInfo.InvariantCulture) * 100,
 								100,100
 								);
 							gp.Flatten();
@@ -610,8 +610,8 @@ namespace SVGDOM{
 			// parse as single numbers, or the conversion throws.
 			if(_by.animVal.Length > 0 && _to.animVal.Length == 0 && _from.animVal.Length != 0){
 				_to.animVal =
-					Convert.ToString(Convert.ToSingle(_from.animVal) +
-						Convert.ToSingle(_by.animVal));
+					Convert.ToString(Convert.ToSingle(_from.animVal, System.Globalization.CultureInfo.InvariantCulture) +
+						Convert.ToSingle(_by.animVal, System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture);
 			}else if(_by.animVal.Length > 0 && _to.animVal.Length == 0 && _from.animVal.Length == 0){
 				// With only "by" given, the starting value comes from the target's current
 				// attribute.
@@ -623,8 +623,8 @@ namespace SVGDOM{
 				if(_targetElement.GetAttributeNode(attributeName.animVal,Prefix) != null){
 					_from.animVal = _targetElement.GetAttribute(attributeName.animVal);
 					_to.animVal = 
-						Convert.ToString(Convert.ToSingle(_from.animVal) +
-							Convert.ToSingle(_by.animVal));
+						Convert.ToString(Convert.ToSingle(_from.animVal, System.Globalization.CultureInfo.InvariantCulture) +
+							Convert.ToSingle(_by.animVal, System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture);
 				}
 			}else if(_by.animVal.Length == 0 && _to.animVal.Length != 0 && _from.animVal.Length == 0 && _values == null){
 				if (_targetElement != null)

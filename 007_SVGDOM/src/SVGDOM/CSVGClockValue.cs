@@ -28,7 +28,7 @@ namespace SVGDOM
 				// value should be in seconds
 				string							tws					= _valueAsString.Replace("s", "");
 				tws.Trim();
-				_value											= System.Convert.ToSingle(tws);
+				_value											= System.Convert.ToSingle(tws, System.Globalization.CultureInfo.InvariantCulture);
 				return;
 			}
 			if(_valueAsString.EndsWith("ms")==true)
@@ -36,7 +36,7 @@ namespace SVGDOM
 				// value should be in milliseconds
 				string							tws					= _valueAsString.Replace("ms", "");
 				tws.Trim();
-				_value											= System.Convert.ToSingle(tws);
+				_value											= System.Convert.ToSingle(tws, System.Globalization.CultureInfo.InvariantCulture);
 				// adjust for milliseconds
 				_value											/= 1000.0f;
 				return;
@@ -50,13 +50,13 @@ namespace SVGDOM
 			if (_valueAsString.EndsWith("min") == true)
 			{
 				// value should be in minutes
-				_value											= System.Convert.ToSingle(_valueAsString.Replace("min", "")) * 60.0f;
+				_value											= System.Convert.ToSingle(_valueAsString.Replace("min", ""), System.Globalization.CultureInfo.InvariantCulture) * 60.0f;
 				return;
 			}
 			if (_valueAsString.EndsWith("h") == true)
 			{
 				// value should be in hours
-				_value											= System.Convert.ToSingle(_valueAsString.Replace("h", "")) * 3600.0f;
+				_value											= System.Convert.ToSingle(_valueAsString.Replace("h", ""), System.Globalization.CultureInfo.InvariantCulture) * 3600.0f;
 				return;
 			}
 			if (_valueAsString.Contains(":") == true)
@@ -65,11 +65,11 @@ namespace SVGDOM
 				string[]						parts				= _valueAsString.Split(':');
 				_value											= 0.0f;
 				foreach (string part in parts)
-					_value										= _value * 60.0f + System.Convert.ToSingle(part);
+					_value										= _value * 60.0f + System.Convert.ToSingle(part, System.Globalization.CultureInfo.InvariantCulture);
 				return;
 			}
 			// no symbols found, let's just take the value as seconds
-			_value												= System.Convert.ToSingle(_valueAsString);
+			_value												= System.Convert.ToSingle(_valueAsString, System.Globalization.CultureInfo.InvariantCulture);
 		}
 
 		public float value

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Specialized;
+using System.Globalization;
 using System.Xml;
 using System.Drawing.Drawing2D;
 
@@ -77,10 +78,10 @@ namespace SVGDOM
                         vals = CSVGParse.StringListFromString(attrValue);
                         if (vals.Count == 4)
                         {
-                            _viewBox.baseVal.x = Convert.ToSingle(vals[0]);
-                            _viewBox.baseVal.y = Convert.ToSingle(vals[1]);
-                            _viewBox.baseVal.width = Convert.ToSingle(vals[2]);
-                            _viewBox.baseVal.height = Convert.ToSingle(vals[3]);
+                            _viewBox.baseVal.x = Convert.ToSingle(vals[0], CultureInfo.InvariantCulture);
+                            _viewBox.baseVal.y = Convert.ToSingle(vals[1], CultureInfo.InvariantCulture);
+                            _viewBox.baseVal.width = Convert.ToSingle(vals[2], CultureInfo.InvariantCulture);
+                            _viewBox.baseVal.height = Convert.ToSingle(vals[3], CultureInfo.InvariantCulture);
                             // NaN becomes 0 component by component, so a single "NaN" entry does
                             // not spread into the scaling that uses the box later.
                             if (float.IsNaN(_viewBox.baseVal.x))

@@ -1,6 +1,7 @@
 using System;
 using System.Xml;
 using System.Collections.Specialized;
+using System.Globalization;
 using System.Drawing.Drawing2D;
 using SVGDOM.Extended;
 
@@ -108,19 +109,19 @@ namespace SVGDOM
 						// error.
 						if (stl.Count == 4)
 						{
-							// Convert.ToSingle uses the current culture, so a comma decimal locale
-							// may misread "1.5".
-							_viewBox.baseVal.x = Convert.ToSingle( stl[0] );
-							_viewBox.baseVal.y = Convert.ToSingle( stl[1] );
-							_viewBox.baseVal.width = Convert.ToSingle( stl[2] );
-							_viewBox.baseVal.height = Convert.ToSingle( stl[3] );
+							// Convert.ToSingle uses the invariant culture, so a comma decimal locale
+							// still reads "1.5" as one and a half.
+							_viewBox.baseVal.x = Convert.ToSingle( stl[0], CultureInfo.InvariantCulture );
+							_viewBox.baseVal.y = Convert.ToSingle( stl[1], CultureInfo.InvariantCulture );
+							_viewBox.baseVal.width = Convert.ToSingle( stl[2], CultureInfo.InvariantCulture );
+							_viewBox.baseVal.height = Convert.ToSingle( stl[3], CultureInfo.InvariantCulture );
 						};
 						break;
 					case "translateX":
-						translateX =Convert.ToSingle( attrValue);
+						translateX =Convert.ToSingle( attrValue, CultureInfo.InvariantCulture);
 						break;
 					case "translateY":
-						translateY =Convert.ToSingle( attrValue);
+						translateY =Convert.ToSingle( attrValue, CultureInfo.InvariantCulture);
 						break;
 					default:
 						return base.LoadSVGElementFromXMLNode(attrName, attrValue);
@@ -161,17 +162,17 @@ namespace SVGDOM
 					if (stl.Count == 4)
 					{
 						// Unlike x, y, width and height, a viewBox change goes to the base value.
-						_viewBox.baseVal.x = Convert.ToSingle(stl[0]);
-						_viewBox.baseVal.y = Convert.ToSingle(stl[1]);
-						_viewBox.baseVal.width = Convert.ToSingle(stl[2]);
-						_viewBox.baseVal.height = Convert.ToSingle(stl[3]);
+						_viewBox.baseVal.x = Convert.ToSingle(stl[0], CultureInfo.InvariantCulture);
+						_viewBox.baseVal.y = Convert.ToSingle(stl[1], CultureInfo.InvariantCulture);
+						_viewBox.baseVal.width = Convert.ToSingle(stl[2], CultureInfo.InvariantCulture);
+						_viewBox.baseVal.height = Convert.ToSingle(stl[3], CultureInfo.InvariantCulture);
 					}
 					break;
 				case "translateX":
-					translateX =Convert.ToSingle( attributeValue);
+					translateX =Convert.ToSingle( attributeValue, CultureInfo.InvariantCulture);
 					break;
 				case "translateY":
-					translateY =Convert.ToSingle( attributeValue);
+					translateY =Convert.ToSingle( attributeValue, CultureInfo.InvariantCulture);
 					break;
 			}
 			return true;

@@ -1,6 +1,7 @@
 using System;
 using System.Xml;
 using System.Collections;
+using System.Globalization;
 using SVGDOM;
 using DOM;
 
@@ -57,7 +58,7 @@ namespace SVGDOM
 						}
 						else
 						{
-							_cx.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""))/100.0f;
+							_cx.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 						}
 						break;
 
@@ -68,7 +69,7 @@ namespace SVGDOM
 						}
 						else
 						{
-							_cy.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""))/100.0f;
+							_cy.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 						}
 						break;
 					case "fx" :
@@ -78,7 +79,7 @@ namespace SVGDOM
 						}
 						else
 						{
-							_fx.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""))/100.0f;
+							_fx.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 						}
 						break;
 					case "fy" :
@@ -88,7 +89,7 @@ namespace SVGDOM
 						}
 						else
 						{
-							_fy.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""))/100.0f;
+							_fy.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 						}
 						break;
 					case "r" :
@@ -98,7 +99,7 @@ namespace SVGDOM
 						}
 						else
 						{
-							_r.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""))/100.0f;
+							_r.baseVal.value = Convert.ToSingle(attrValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 						}
 						break;
 					default :
@@ -127,31 +128,31 @@ namespace SVGDOM
 					if(attributeValue.IndexOf('%') ==-1)
 						_cx.animVal.valueAsString = attributeValue;
 					else
-						_cx.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
+						_cx.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 					break;    
 				case "cy" :    
 					if(attributeValue.IndexOf('%') ==-1)
 						_cy.animVal.valueAsString = attributeValue;
 					else
-						_cy.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
+						_cy.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 					break;    
 				case "fx" :    
 					if(attributeValue.IndexOf('%') ==-1)
 						_fx.animVal.valueAsString = attributeValue;
 					else
-						_fx.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
+						_fx.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 					break;    
 				case "fy" :    
 					if(attributeValue.IndexOf('%') ==-1)
 						_fy.animVal.valueAsString = attributeValue;
 					else
-						_fy.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
+						_fy.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 					break;    
 				case "r" :    
 					if(attributeValue.IndexOf('%') ==-1)
 						_r.animVal.valueAsString = attributeValue;
 					else
-						_r.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""))/100.0f;
+						_r.animVal.value = Convert.ToSingle(attributeValue.Replace("%", ""), CultureInfo.InvariantCulture)/100.0f;
 					break;    
 					
 			} 	

@@ -413,10 +413,10 @@ namespace SVGDOM {
                             CSVGParse.StringListFromString(attrValue);
                         if (coordNums.Count == 4)
                         {
-                            _viewBox.baseVal.x = Convert.ToSingle(coordNums[0]);
-                            _viewBox.baseVal.y = Convert.ToSingle(coordNums[1]);
-                            _viewBox.baseVal.width = Convert.ToSingle(coordNums[2]);
-                            _viewBox.baseVal.height = Convert.ToSingle(coordNums[3]);
+                            _viewBox.baseVal.x = Convert.ToSingle(coordNums[0], System.Globalization.CultureInfo.InvariantCulture);
+                            _viewBox.baseVal.y = Convert.ToSingle(coordNums[1], System.Globalization.CultureInfo.InvariantCulture);
+                            _viewBox.baseVal.width = Convert.ToSingle(coordNums[2], System.Globalization.CultureInfo.InvariantCulture);
+                            _viewBox.baseVal.height = Convert.ToSingle(coordNums[3], System.Globalization.CultureInfo.InvariantCulture);
                             if (float.IsNaN(_viewBox.baseVal.x)) _viewBox.baseVal.x = 0;
                             if (float.IsNaN(_viewBox.baseVal.y)) _viewBox.baseVal.y = 0;
                             if (float.IsNaN(_viewBox.baseVal.width)) _viewBox.baseVal.width = 0;
@@ -490,10 +490,10 @@ namespace SVGDOM {
                     coordNums = CSVGParse.StringListFromString(attributeValue);
                     if (coordNums.Count == 4)
                     {
-                        _viewBox.animVal.x = Convert.ToSingle(coordNums[0]);
-                        _viewBox.animVal.y = Convert.ToSingle(coordNums[1]);
-                        _viewBox.animVal.width = Convert.ToSingle(coordNums[2]);
-                        _viewBox.animVal.height = Convert.ToSingle(coordNums[3]);
+                        _viewBox.animVal.x = Convert.ToSingle(coordNums[0], System.Globalization.CultureInfo.InvariantCulture);
+                        _viewBox.animVal.y = Convert.ToSingle(coordNums[1], System.Globalization.CultureInfo.InvariantCulture);
+                        _viewBox.animVal.width = Convert.ToSingle(coordNums[2], System.Globalization.CultureInfo.InvariantCulture);
+                        _viewBox.animVal.height = Convert.ToSingle(coordNums[3], System.Globalization.CultureInfo.InvariantCulture);
                         if (float.IsNaN(_viewBox.animVal.x)) _viewBox.animVal.x = 0;
                         if (float.IsNaN(_viewBox.animVal.y)) _viewBox.animVal.y = 0;
                         if (float.IsNaN(_viewBox.animVal.width)) _viewBox.animVal.width = 0;

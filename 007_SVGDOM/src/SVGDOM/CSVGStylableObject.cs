@@ -333,7 +333,7 @@ namespace SVGDOM
 					}break;
 					case cssPropertyType.CSS_PROPERTY_FILL_OPACITY:
 					{
-						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue));
+						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture));
 					}break;
 					case cssPropertyType.CSS_PROPERTY_COLOR:
 					{
@@ -417,7 +417,7 @@ namespace SVGDOM
 					{
 						if (attributeValue != "")
 						{
-							HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue));
+							HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture));
 						}
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STOP_COLOR:
@@ -426,7 +426,7 @@ namespace SVGDOM
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STROKE_DASHOFFSET:
 					{
-						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue));
+						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture));
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STROKE_LINECAP:
 					{
@@ -448,7 +448,7 @@ namespace SVGDOM
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STOP_OPACITY:
 					{
-						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue));
+						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture));
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STROKE:
 					{
@@ -468,17 +468,17 @@ namespace SVGDOM
 							StringCollection tmpStrings = MiscStrings.StringListFromString(attributeValue);
 							float[] tmpFloatArray = new float[tmpStrings.Count];
 							for (int i=0; i< tmpStrings.Count;i++)
-								tmpFloatArray[i]=Convert.ToSingle(tmpStrings[i]);
+								tmpFloatArray[i]=Convert.ToSingle(tmpStrings[i], System.Globalization.CultureInfo.InvariantCulture);
 							HashTableAdd(hashTable, cssPropertyType.CSS_PROPERTY_STROKE_DASHARRAY, tmpFloatArray);
 						}
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STROKE_MITERLIMIT:
 					{
-						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue));
+						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture));
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STROKE_OPACITY:
 					{
-						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue));
+						HashTableAdd(hashTable, tmpCSSPropertyType, Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture));
 					}break;
 					case cssPropertyType.CSS_PROPERTY_STROKE_WIDTH:
 					{

@@ -2,6 +2,7 @@ using System;
 using System.Xml;
 using System.Windows.Forms.Design;
 using System.Collections.Specialized;
+using System.Globalization;
 using System.Windows.Forms;
 
 namespace SVGDOM
@@ -56,10 +57,10 @@ namespace SVGDOM
                         StringCollection parameters = CSVGParse.StringListFromString(attrValue);
                         if (parameters.Count == 4)
                         {
-                            this._viewBox.baseVal.x = Convert.ToSingle(parameters[0]);
-                            this._viewBox.baseVal.y = Convert.ToSingle(parameters[1]);
-                            this._viewBox.baseVal.width = Convert.ToSingle(parameters[2]);
-                            this._viewBox.baseVal.height = Convert.ToSingle(parameters[3]);
+                            this._viewBox.baseVal.x = Convert.ToSingle(parameters[0], CultureInfo.InvariantCulture);
+                            this._viewBox.baseVal.y = Convert.ToSingle(parameters[1], CultureInfo.InvariantCulture);
+                            this._viewBox.baseVal.width = Convert.ToSingle(parameters[2], CultureInfo.InvariantCulture);
+                            this._viewBox.baseVal.height = Convert.ToSingle(parameters[3], CultureInfo.InvariantCulture);
                         }
                         break;
                     case "viewTarget":

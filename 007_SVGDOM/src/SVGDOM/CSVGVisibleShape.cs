@@ -511,7 +511,7 @@ namespace SVGDOM
 					else
 					{
 						string width = pat.width.animVal.valueAsString.Replace("%", "");
-						ptw = (int)(element2.getBBox().width * (Convert.ToSingle(width)/100));
+						ptw = (int)(element2.getBBox().width * (Convert.ToSingle(width, System.Globalization.CultureInfo.InvariantCulture)/100));
 					}
 				}
 				
@@ -524,7 +524,7 @@ namespace SVGDOM
 					else
 					{
 						string height = pat.height.animVal.valueAsString.Replace("%", "");
-						pth = (int)(element2.getBBox().height * (Convert.ToSingle(height)/100));
+						pth = (int)(element2.getBBox().height * (Convert.ToSingle(height, System.Globalization.CultureInfo.InvariantCulture)/100));
 					}
 				}
 				
@@ -548,7 +548,7 @@ namespace SVGDOM
 						else
 						{
 							string width = pat2.width.animVal.valueAsString.Replace("%", "");
-							ptw = (int)(element2.getBBox().width * (Convert.ToSingle(width)/100));
+							ptw = (int)(element2.getBBox().width * (Convert.ToSingle(width, System.Globalization.CultureInfo.InvariantCulture)/100));
 						}
 					}
 									
@@ -561,7 +561,7 @@ namespace SVGDOM
 						else
 						{
 							string height = pat2.height.animVal.valueAsString.Replace("%", "");
-							pth = (int)(element2.getBBox().height * (Convert.ToSingle(height)/100)); 
+							pth = (int)(element2.getBBox().height * (Convert.ToSingle(height, System.Globalization.CultureInfo.InvariantCulture)/100)); 
 						}
 					}
 				}

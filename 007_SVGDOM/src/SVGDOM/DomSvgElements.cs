@@ -419,14 +419,14 @@ namespace SVGDOM
 					// 3 units.
 					if (this._baselineShift.m_animVal.IndexOf('%') == -1)
 					{
-						pointF.Y = pointF.Y + Convert.ToSingle(this._baselineShift.m_animVal) * -1f;
+						pointF.Y = pointF.Y + Convert.ToSingle(this._baselineShift.m_animVal, CultureInfo.InvariantCulture) * -1f;
 					}
 					else
 					{
 						// A percentage scales the font size. Example: "50%" with FontSize 20 gives
 						// 0.5 * -1 * 20 = -10, raising text by 10.
 						float single = Convert.ToSingle
-                            (this._baselineShift.m_animVal.Replace("%", "")) / 100f * 
+                            (this._baselineShift.m_animVal.Replace("%", ""), CultureInfo.InvariantCulture) / 100f * 
                             -1f;
 						pointF.Y += this.FontSize * single;
 					}

@@ -309,12 +309,12 @@ namespace SVGDOM
 		protected float m_baseVal = -1f;
 		public bool HandleLoadNode(string attributeValue)
 		{
-			this.m_baseVal = System.Convert.ToSingle(attributeValue);
+			this.m_baseVal = System.Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture);
 			return true;
 		}
 		public bool HandleNodeChange(string attributeValue)
 		{
-			this.m_animVal = System.Convert.ToSingle(attributeValue);
+			this.m_animVal = System.Convert.ToSingle(attributeValue, System.Globalization.CultureInfo.InvariantCulture);
 			return true;
 		}
 		public void ResetAnimatedValue()
@@ -392,10 +392,10 @@ namespace SVGDOM
 			// components become 0.
 			if (stringCollection.Count == 4)
 			{
-				this.m_baseVal.x = System.Convert.ToSingle(stringCollection[0]);
-				this.m_baseVal.y = System.Convert.ToSingle(stringCollection[1]);
-				this.m_baseVal.width = System.Convert.ToSingle(stringCollection[2]);
-				this.m_baseVal.height = System.Convert.ToSingle(stringCollection[3]);
+				this.m_baseVal.x = System.Convert.ToSingle(stringCollection[0], System.Globalization.CultureInfo.InvariantCulture);
+				this.m_baseVal.y = System.Convert.ToSingle(stringCollection[1], System.Globalization.CultureInfo.InvariantCulture);
+				this.m_baseVal.width = System.Convert.ToSingle(stringCollection[2], System.Globalization.CultureInfo.InvariantCulture);
+				this.m_baseVal.height = System.Convert.ToSingle(stringCollection[3], System.Globalization.CultureInfo.InvariantCulture);
 				if (float.IsNaN(this.m_baseVal.x))
 				{
 					this.m_baseVal.x = 0f;
@@ -427,10 +427,10 @@ namespace SVGDOM
 			StringCollection stringCollection = CSVGParse.StringListFromString(attributeValue);
 			if (stringCollection.Count == 4)
 			{
-				this.m_animVal.x = System.Convert.ToSingle(stringCollection[0]);
-				this.m_animVal.y = System.Convert.ToSingle(stringCollection[1]);
-				this.m_animVal.width = System.Convert.ToSingle(stringCollection[2]);
-				this.m_animVal.height = System.Convert.ToSingle(stringCollection[3]);
+				this.m_animVal.x = System.Convert.ToSingle(stringCollection[0], System.Globalization.CultureInfo.InvariantCulture);
+				this.m_animVal.y = System.Convert.ToSingle(stringCollection[1], System.Globalization.CultureInfo.InvariantCulture);
+				this.m_animVal.width = System.Convert.ToSingle(stringCollection[2], System.Globalization.CultureInfo.InvariantCulture);
+				this.m_animVal.height = System.Convert.ToSingle(stringCollection[3], System.Globalization.CultureInfo.InvariantCulture);
 				if (float.IsNaN(this.m_animVal.x))
 				{
 					this.m_animVal.x = 0f;
@@ -652,11 +652,11 @@ namespace SVGDOM
 			StringCollection stringCollection = CSVGParse.StringListFromString(xyString);
 			if (stringCollection.Count > 0)
 			{
-				result.X = System.Convert.ToSingle(stringCollection[0]);
+				result.X = System.Convert.ToSingle(stringCollection[0], System.Globalization.CultureInfo.InvariantCulture);
 			}
 			if (stringCollection.Count > 1)
 			{
-				result.Y = System.Convert.ToSingle(stringCollection[1]);
+				result.Y = System.Convert.ToSingle(stringCollection[1], System.Globalization.CultureInfo.InvariantCulture);
 			}
 			return result;
 		}
@@ -865,8 +865,8 @@ namespace SVGDOM
 				int num = 0;
 				for (int i = 0; i + 1 < stringCollection.Count; i++, i++)
 				{
-					this._floatValues[num].X = System.Convert.ToSingle(stringCollection[i]);
-					this._floatValues[num].Y = System.Convert.ToSingle(stringCollection[i + 1]);
+					this._floatValues[num].X = System.Convert.ToSingle(stringCollection[i], System.Globalization.CultureInfo.InvariantCulture);
+					this._floatValues[num].Y = System.Convert.ToSingle(stringCollection[i + 1], System.Globalization.CultureInfo.InvariantCulture);
 					num++;
 				}
 			}
@@ -1063,13 +1063,13 @@ namespace SVGDOM
 					{
 						// The from and to values of a transform animation are parsed as a single
 						// number.
-						this._fromValue = System.Convert.ToSingle(this.from.animVal);
+						this._fromValue = System.Convert.ToSingle(this.from.animVal, System.Globalization.CultureInfo.InvariantCulture);
 					}
 					break;
 				case "to":
 					if (attributeValue.Length > 0)
 					{
-						this._toValue = System.Convert.ToSingle(this.to.animVal);
+						this._toValue = System.Convert.ToSingle(this.to.animVal, System.Globalization.CultureInfo.InvariantCulture);
 					}
 					break;
 			}

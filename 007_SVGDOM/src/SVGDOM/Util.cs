@@ -339,9 +339,9 @@ namespace SVGDOM {
                   i=0;
                   foreach(string stringValue in colorValuesStrings) {
                      if (stringValue.IndexOf('%')!=-1)
-                        colorValues[i] = Convert.ToSingle(colorValuesStrings[i].Replace("%", ""))*2.55F;
+                        colorValues[i] = Convert.ToSingle(colorValuesStrings[i].Replace("%", ""), System.Globalization.CultureInfo.InvariantCulture)*2.55F;
                      else
-                        colorValues[i] = Convert.ToSingle(colorValuesStrings[i]);
+                        colorValues[i] = Convert.ToSingle(colorValuesStrings[i], System.Globalization.CultureInfo.InvariantCulture);
                      i++;
                   }
                   return(Color.FromArgb((int)(opacity*255), Convert.ToInt32(colorValues[0]), Convert.ToInt32(colorValues[1]), Convert.ToInt32(colorValues[2])));
