@@ -1,7 +1,9 @@
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using SVGVIEW;
 using Xunit;
 
@@ -114,5 +116,21 @@ public class RenderTests
             Assert.InRange(middle.Left + middle.Width / 2, 96, 104);
             Assert.InRange(end.Right, 92, 101);
         }
+    }
+
+    [Fact]
+    public void DecimalsReadTheSameUnderACommaDecimalCulture()
+    {
+        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+        try
+        {
+            using (Bitmap bmp = Render("<rect x='20.5' y='20.5' width='1' height='40.5' fill='red'><animate attributeName='width' from='40.5' to='40.5' dur='1s' fill='freeze'/></rect>"))
+            {
+                AssertColor(Color.Red, bmp.GetPixel(55, 40));
+                AssertColor(Color.White, bmp.GetPixel(70, 40));
+            }
+        }
+        finally { Thread.CurrentThread.CurrentCulture = culture; }
     }
 }
