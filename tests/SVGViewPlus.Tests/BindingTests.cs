@@ -12,10 +12,10 @@ public class BindingTests
     const string Target = "<rect id='src' width='12' height='10'/><rect id='r' y='20' width='10' height='10'>" +
         "<set attributeName='width' to='{data}' begin='0s' dur='10s'/></rect>";
 
-    static string WebRequest(string url)
+    static string WebRequest(string url, string parameters = "<w>{src.width}</w>")
     {
         return Target + "<wr:webrequest id='data' url='" + url + "'><wr:soap><soap:Envelope xmlns:soap='http://schemas.xmlsoap.org/soap/envelope/'>" +
-            "<soap:Body><GetWidth xmlns='http://tempuri.org'><w>{src.width}</w></GetWidth></soap:Body></soap:Envelope></wr:soap></wr:webrequest>";
+            "<soap:Body><GetWidth xmlns='http://tempuri.org'>" + parameters + "</GetWidth></soap:Body></soap:Envelope></wr:soap></wr:webrequest>";
     }
 
     static int FreePort()
@@ -27,8 +27,10 @@ public class BindingTests
         return port;
     }
 
-    [Fact]
-    public void SetTakesTheResultOfASoapCallThatCarriesAnotherElementsValue()
+    [Theory]
+    [InlineData("<w>{src.width}</w>")]
+    [InlineData("<w>{src.width}</w><h>{src.height}</h>")]
+    public void SetTakesTheResultOfASoapCallThatCarriesAnotherElementsValue(string parameters)
     {
         string url = "http://127.0.0.1:" + FreePort() + "/service/";
         string request = null, action = null;
@@ -58,12 +60,12 @@ public class BindingTests
 
             using (ViewerRun run = new ViewerRun())
             {
-                run.Load(WebRequest(url), "xmlns:wr='urn:webrequest'");
+                run.Load(WebRequest(url, parameters), "xmlns:wr='urn:webrequest'");
                 Assert.True(run.Until(() => run.Width("r") == 77), "width " + run.Width("r"));
             }
         }
         Assert.Equal("http://tempuri.org/GetWidth", action);
-        Assert.Contains("<w>12</w>", request);
+        Assert.Contains(parameters.Replace("{src.width}", "12").Replace("{src.height}", "10"), request);
     }
 
     [Fact]

@@ -59,6 +59,13 @@ public class MediaTests
             Control window = (Control)Assert.Single(run.View.Controls);
             Assert.Equal(new Rectangle(10, 20, 60, 40), window.Bounds);
 
+            // A redraw resets the video: the old player stops, a new one plays in a single window.
+            run.View.Document.rootElement.forceRedraw();
+            Assert.Equal("Stopped", Status(video));
+            video = Video(run, "v");
+            Assert.Equal("Playing", Status(video));
+            Assert.Single(run.View.Controls);
+
             run.Load("<rect width='5' height='5'/>");
             Assert.Equal("Stopped", Status(video));
         }

@@ -36,6 +36,12 @@ public class RenderTests
     [InlineData("<g transform='scale(100)'><path d='M0 0 H.5 V1 H0 Z' fill='red'/></g>", 25, 50, 75, 50)]
     [InlineData("<marker id='m'><rect width='4' height='4' fill='blue'/></marker><path d='M10 10' stroke='red' marker-start='url(#m)' marker-end='url(#m)'/>" +
         "<rect x='50' y='50' width='40' height='40' fill='red'/>", 70, 70, 30, 30)]
+    [InlineData("<defs><linearGradient id='g' x1='0' y1='0' x2='1' y2='0'><stop offset='0' stop-color='red'/><stop offset='0.5' stop-color='red'/>" +
+        "</linearGradient></defs><rect width='100' height='50' fill='url(#g)'/>", 95, 25, 50, 75)]
+    [InlineData("<defs><pattern id='p' x='10' width='10' height='10' patternUnits='userSpaceOnUse'><rect width='10' height='10' fill='red'/></pattern></defs>" +
+        "<rect width='100' height='50' fill='url(#p)'/>", 55, 25, 50, 75)]
+    [InlineData("<defs><symbol id='s' viewBox='10 10 20 20'><rect x='10' y='10' width='20' height='20' fill='red'/></symbol></defs>" +
+        "<use xmlns:xlink='http://www.w3.org/1999/xlink' xlink:href='#s' width='40' height='40'/>", 5, 5, 45, 45)]
     public void ShapeIsPaintedInsideAndNotOutside(string body, int inX, int inY, int outX, int outY)
     {
         using (Bitmap bmp = Render(body))

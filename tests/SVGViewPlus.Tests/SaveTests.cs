@@ -1,8 +1,10 @@
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.IO;
 using System.Text;
+using System.Threading;
 using SVGVIEW;
 using Xunit;
 
@@ -57,5 +59,23 @@ public class SaveTests
             Assert.NotSame(cache, element.GetBitmapCache());
             Assert.Equal(200, element.GetBitmapCache().Width);
         }
+    }
+
+    [Fact]
+    public void StaticElementLoadThatFailsLeavesTheThreadCultureAsItWas()
+    {
+        CultureInfo before = Thread.CurrentThread.CurrentCulture;
+        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+        try
+        {
+            using (SVGUIElement element = new SVGUIElement())
+            {
+                Assert.Throws<Exception>(() => element.Load("/nonexistent/x.svg", 10, 10, 96));
+                Assert.Equal(",", Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator);
+                Assert.Throws<Exception>(() => element.Load(new MemoryStream(Encoding.UTF8.GetBytes("<svg")), 10, 10, 96));
+                Assert.Equal(",", Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator);
+            }
+        }
+        finally { Thread.CurrentThread.CurrentCulture = before; }
     }
 }

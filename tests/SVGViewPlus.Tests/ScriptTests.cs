@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using Xunit;
 
@@ -30,6 +31,21 @@ public class ScriptTests
         {
             run.Load("<rect id='r' width='5' height='5'/><script xlink:href='" + dll + "'/>");
             Assert.Same(run.View.Document.getElementById("r"), Assert.Single(run.Data));
+        }
+    }
+
+    [Fact]
+    public void CSharpFileWithoutATypeIsCompiledByItsExtension()
+    {
+        string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".cs");
+        File.WriteAllText(file, "using System; using System.Globalization; using System.Windows.Forms; using SVGDOM;\n" +
+            "public class App : IApplication { public void Initialize(ISvgDocument doc) {\n" +
+            "((SVGVIEW.SVGViewControl)doc.window).SetUserData(1.5.ToString(CultureInfo.InvariantCulture)); } }");
+        using (ViewerRun run = new ViewerRun())
+        {
+            run.Load("<script xlink:href='" + file + "'/>");
+            Assert.Empty(run.Dialogs);
+            Assert.Equal(new object[] { "1.5" }, run.Data);
         }
     }
 
