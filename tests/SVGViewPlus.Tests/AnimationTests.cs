@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Threading;
+using SVGDOM;
 using Xunit;
 
 [Collection("Screen")]
@@ -61,5 +62,70 @@ public class AnimationTests
             live.Run(() => live.View.AnimateSuspend());
             live.Run(() => live.View.AnimateResume());
         }
+    }
+
+    // The animated x of a rect.
+    static float X(LiveView live, string id)
+    {
+        return live.Run(() => ((ISvgRectElement)live.View.SVGDocument.getElementById(id)).x.animVal.value);
+    }
+
+    // The x of the first transform of a shape, the translate an animation puts there.
+    static float TranslateX(LiveView live, string id)
+    {
+        return live.Run(() =>
+        {
+            ISvgTransformList list = ((ISvgTransformable)live.View.SVGDocument.getElementById(id)).transform.animVal;
+            return list.numberOfItems > 0 ? list.getItem(0).matrix.e : 0;
+        });
+    }
+
+    // The x of the animated first move of a path.
+    static float MoveX(LiveView live, string id)
+    {
+        return live.Run(() =>
+        {
+            ISvgPathSegList list = ((ISvgPathElement)live.View.SVGDocument.getElementById(id)).animatedPathSegList;
+            return list.numberOfItems > 0 ? ((ISvgPathSegMovetoAbs)list.getItem(0)).x : 0;
+        });
+    }
+
+    [Fact]
+    public void ValuesListsOfThreePointsOrPathsGoThroughTheLastSpanFromItsStart()
+    {
+        using (LiveView live = new LiveView(
+            "<rect id='r' width='20' height='20' fill='red'><animateTransform attributeName='transform' type='translate' values='0 0;0 0;160 0' dur='4s' fill='freeze'/></rect>" +
+            "<path id='p' d='M0 100 h20 v20 h-20 z' fill='red'><animate attributeName='d' values='M0 100 h20 v20 h-20 z;M0 100 h20 v20 h-20 z;M160 100 h20 v20 h-20 z' dur='4s' fill='freeze'/></path>"))
+        {
+            // Both hold still over the first span and start the last one from 0; the wait ends before the animations do.
+            bool translated = false, moved = false;
+            Assert.True(LiveView.WaitFor(() =>
+            {
+                translated |= TranslateX(live, "r") > 10 && TranslateX(live, "r") < 60;
+                moved |= MoveX(live, "p") > 10 && MoveX(live, "p") < 60;
+                return translated && moved;
+            }, 3000), "translated " + translated + ", moved " + moved);
+        }
+    }
+
+    [Fact]
+    public void AdditiveFromToAddsTheBaseValue()
+    {
+        using (LiveView live = new LiveView("<rect id='r' x='50' width='20' height='20' fill='red'><animate attributeName='x' from='0' to='100' additive='sum' dur='2s' fill='freeze'/></rect>"))
+            Assert.True(LiveView.WaitFor(() => X(live, "r") > 120), "the base value was not added");
+    }
+
+    [Theory]
+    [InlineData("<animate attributeName='x' from='0' to='160' keyTimes='0;1' dur='2s' fill='freeze'/>")]
+    [InlineData("<animateMotion from='0,0' to='160,0' keyTimes='0;1' begin='0s' dur='2s' fill='freeze'/>")]
+    [InlineData("<animate attributeName='x' from='0' to='160' repeatCount='1.5' dur='2s' fill='freeze'/>")]
+    [InlineData("<set attributeName='x' to='160' begin='0s' repeatCount='1.5' dur='2s'/>")]
+    [InlineData("<animateMotion values='0 0 160 0 5' begin='0s' dur='2s' fill='freeze'/>")]
+    [InlineData("<animate attributeName='x' from='0' to='160' dur='0:00:02' fill='freeze'/>")]
+    [InlineData("<animateMotion values='0 0 160 0' begin='0s' repeatCount='1.5' dur='2s' fill='freeze'/>")]
+    public void KeyTimesWithoutValuesFractionalRepeatsOddValueCountsAndClockValuesStillAnimate(string animation)
+    {
+        using (LiveView live = new LiveView("<rect id='r' width='20' height='20' fill='red'>" + animation + "</rect>"))
+            Assert.True(LiveView.WaitFor(() => X(live, "r") + TranslateX(live, "r") > 100), "did not move");
     }
 }
