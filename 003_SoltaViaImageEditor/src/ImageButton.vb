@@ -3129,7 +3129,7 @@ End Function
                     End Select
                 End If
                 Dim oldLum As Integer = 0
-                Dim newLum As Integer = Me.NewLuma(-333, True)
+                Dim newLum As Integer = Me.NewLuma(ShadowAdj, True)
 
                 Return ColorFromHLS(_hue, newLum - CInt((newLum - oldLum) * percDarker), _saturation)
 
@@ -3177,7 +3177,7 @@ End Function
                     End Select
                 End If
                 Dim oldLum As Integer = Luminosity
-                Dim newLum As Integer = NewLuma(500, True)
+                Dim newLum As Integer = NewLuma(HilightAdj, True)
                 Return ColorFromHLS(_hue, oldLum + CInt((newLum - oldLum) * percLighter), _saturation)
             End Function
 
