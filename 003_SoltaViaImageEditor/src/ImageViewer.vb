@@ -210,7 +210,7 @@ Partial Public Class ImageViewer
                     Select Case m_CaptureMode
                         Case CaptureMode.None
                             Dim ht As HitTestInfo = Me.HitTest(e.X, e.Y)
-                            UpdateCurser1(ht)
+                            UpdateFrameCursor(ht)
                         Case CaptureMode.Move
                             ' Deltas are taken from the capture point and applied to the region
                             ' saved at capture. Each move event therefore starts again from the
@@ -367,7 +367,7 @@ Partial Public Class ImageViewer
                                 End If
                             End If
 
-                            UpdateCurser2(obj, hitTestHandle)
+                            UpdateAnnotationCursor(obj, hitTestHandle)
                         End If
                     End If
 
@@ -619,7 +619,7 @@ Partial Public Class ImageViewer
     ''' Diagonal cursors follow the handle's corner. Top-left and bottom-right share one cursor, and
     ''' top-right and bottom-left the other.
     ''' </summary>
-    Private Sub UpdateCurser1(ByVal ht As HitTestInfo)
+    Private Sub UpdateFrameCursor(ByVal ht As HitTestInfo)
         Select Case ht.Type
             Case HitTestType.None
                 Me.Cursor = Cursors.Default
@@ -640,7 +640,7 @@ Partial Public Class ImageViewer
         End Select
     End Sub
 
-    Private Sub UpdateCurser2(ByVal obj As Leadtools.Annotations.AnnObject, ByVal onHandle As Boolean)
+    Private Sub UpdateAnnotationCursor(ByVal obj As Leadtools.Annotations.AnnObject, ByVal onHandle As Boolean)
         ' update mouse cursor and the focus rectangle
         If obj IsNot Nothing Then
             Dim newObjectEditing As Leadtools.Annotations.AnnObject = Nothing
@@ -976,7 +976,7 @@ Partial Public Class ImageViewer
             selectedObj = Nothing
         End If
 
-        UpdateCurser2(Nothing, False)
+        UpdateAnnotationCursor(Nothing, False)
     End Sub
 
 
