@@ -15,7 +15,7 @@ namespace Wizard.Design
 		/// <summary>
 		/// Whether any page was selected at the previous selection change.
 		/// </summary>
-		private bool _bisOld;
+		private bool _pageWasSelected;
 		public WizardDesigner()
 		{
 			_verbs = new DesignerVerbCollection();
@@ -148,9 +148,9 @@ namespace Wizard.Design
 					WizardControl wc = (WizardControl)selectionService.PrimarySelection;
 					// LParam packs the client point as low word x and high word y; casting to
 					// short keeps negative coordinates, e.g. 0x00140032 gives (50, 20).
-					short lParam = (short)((int)msg.LParam & 0xFFFF);
-					short lParamY = (short)(((int)msg.LParam & -65536) >> 16);
-					Point clickPoint = new Point(lParam, lParamY);
+					short x = (short)((int)msg.LParam & 0xFFFF);
+					short y = (short)(((int)msg.LParam & -65536) >> 16);
+					Point clickPoint = new Point(x, y);
 
 					if (msg.HWnd == wc.buttonNext.Handle)
 					{
@@ -216,19 +216,19 @@ namespace Wizard.Design
 					(ISelectionService)GetService(typeof(ISelectionService));
 				if (selectionService == null) return;
 
-				bool bisNew = false;
+				bool pageSelected = false;
 
 				foreach (WizardPage page in _wizardControl.Pages)
 				{
 					if (selectionService.GetComponentSelected(page))
-						bisNew = true;
+						pageSelected = true;
 				}
 
 				// Repaints when page selection turns on or off, and on every change while any page
 				// stays selected.
-				if (_bisOld != bisNew || bisNew == true)
+				if (_pageWasSelected != pageSelected || pageSelected == true)
 				{
-					_bisOld = bisNew;
+					_pageWasSelected = pageSelected;
 					_wizardControl.Invalidate();
 				}
 			}
@@ -373,8 +373,7 @@ namespace Wizard.Design
             {
                 // Locked with no move or size flags, so a page shows no handles and cannot be
                 // dragged or resized.
-                SelectionRules seleccion = SelectionRules.Visible | SelectionRules.Locked;
-                return seleccion;
+                return SelectionRules.Visible | SelectionRules.Locked;
             }
         }
 
@@ -440,7 +439,7 @@ namespace Wizard.Design
 
                 //Inform of the changes.
                 changeService.OnComponentChanged(
-                    (Control)wizardPage, null, null, null);
+                    wizardPage, null, null, null);
             }
             // Terminate the transaction.
             transaction.Commit();
