@@ -251,19 +251,19 @@ namespace Jalterel.Drawing.Imaging.Effects
 
 			// The mask starts blank, is cleared to the outside colour, then the brush paints only
 			// the gradient area over it.
-			Bitmap image_ = new Bitmap (image.Width, image.Height);
-			Graphics g = Graphics.FromImage (image_);
+			Bitmap mask = new Bitmap (image.Width, image.Height);
+			Graphics g = Graphics.FromImage (mask);
 			g.SmoothingMode = SmoothingMode.AntiAlias;
 			g.Clear (backColor);
 			g.FillRectangle (brush, gradientArea);
 			// The Graphics must be released before the mask bitmap is read by another command.
 			g.Dispose ();
 
-			SetAlphaFromMaskCommand sa = new SetAlphaFromMaskCommand (image_);
-			sa.DestinationRectangle = this.DestinationRectangle;
-			sa.Run (image);
+			SetAlphaFromMaskCommand maskCommand = new SetAlphaFromMaskCommand (mask);
+			maskCommand.DestinationRectangle = this.DestinationRectangle;
+			maskCommand.Run (image);
 
-			image_.Dispose ();
+			mask.Dispose ();
 		}
 		/// <summary>
 		/// factor weights c1 and 1 - factor weights c2; the result is always opaque, since only the
@@ -309,8 +309,7 @@ namespace Jalterel.Drawing.Imaging.Effects
 			Rectangle area;
 			// Needs at least two points for every type; _angle is stored for later use by the
 			// class.
-			double angle = this.GetAngle (_points [0], _points [1]);
-			_angle = angle;
+			_angle = this.GetAngle (_points [0], _points [1]);
 
 			_path = new GraphicsPath ();
 			switch (_gradientType) {
@@ -563,7 +562,7 @@ namespace Jalterel.Drawing.Imaging.Effects
 			else {
 				double k = Convert.ToDouble (p1.Y - p2.Y) / Convert.ToDouble (p2.X - p1.X);
 				double B = Math.Atan (k);
-				angle = B * (Convert.ToDouble (180.0F) / Math.PI);
+				angle = B * (180.0 / Math.PI);
 				if (((p2.X - p1.X) < 0) || ((p1.Y - p2.Y) < 0))
 					angle += 180;
 				if (((p2.X - p1.X) > 0) & ((p1.Y - p2.Y) < 0))
