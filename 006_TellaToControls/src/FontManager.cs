@@ -349,12 +349,12 @@ namespace TellaTo.Controls
         }
 
         /// <summary>
-        /// The type parameter named FontItem is an ordinary generic parameter. Items of any type
-        /// are compared by their ToString text, using culture-sensitive string comparison.
+        /// Items of any type are compared by their ToString text, using culture-sensitive string
+        /// comparison.
         /// </summary>
-        public class FontItemComparer<FontItem> : IComparer<FontItem>
+        public class FontItemComparer<T> : IComparer<T>
         {
-            public int Compare(FontItem x, FontItem y)
+            public int Compare(T x, T y)
             {
                 return x.ToString().CompareTo(y.ToString());
             }
