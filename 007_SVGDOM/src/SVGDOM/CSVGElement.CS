@@ -47,24 +47,23 @@ namespace SVGDOM
 		{
 			function = function.Trim();
 			function += "(evt)";
-			string text = eventName;
-			if (text != null)
+			if (eventName != null)
 			{
-				if (!(text == "load"))
+				if (!(eventName == "load"))
 				{
-					if (!(text == "click"))
+					if (!(eventName == "click"))
 					{
-						if (!(text == "mousedown"))
+						if (!(eventName == "mousedown"))
 						{
-							if (!(text == "mouseup"))
+							if (!(eventName == "mouseup"))
 							{
-								if (!(text == "mouseover"))
+								if (!(eventName == "mouseover"))
 								{
-									if (!(text == "mousemove"))
+									if (!(eventName == "mousemove"))
 									{
-										if (!(text == "mouseout"))
+										if (!(eventName == "mouseout"))
 										{
-											if (text == "activate")
+											if (eventName == "activate")
 											{
 												this.AddEvent(function, ref this._activateEvent);
 											}
@@ -112,9 +111,9 @@ namespace SVGDOM
 
 		protected void Draw(XmlNode parentNode, Graphics g)
 		{
-			foreach (XmlNode node1 in parentNode.ChildNodes)
+			foreach (XmlNode childNode in parentNode.ChildNodes)
 			{
-				this.DrawChildNode(node1, g);
+				this.DrawChildNode(childNode, g);
 			}
 		}
 
@@ -281,24 +280,23 @@ namespace SVGDOM
 		{
 			function = function.Trim();
 			function += "(evt)";
-			string text = eventName;
-			if (text != null)
+			if (eventName != null)
 			{
-				if (!(text == "load"))
+				if (!(eventName == "load"))
 				{
-					if (!(text == "click"))
+					if (!(eventName == "click"))
 					{
-						if (!(text == "mousedown"))
+						if (!(eventName == "mousedown"))
 						{
-							if (!(text == "mouseup"))
+							if (!(eventName == "mouseup"))
 							{
-								if (!(text == "mouseover"))
+								if (!(eventName == "mouseover"))
 								{
-									if (!(text == "mousemove"))
+									if (!(eventName == "mousemove"))
 									{
-										if (!(text == "mouseout"))
+										if (!(eventName == "mouseout"))
 										{
-											if (text == "activate")
+											if (eventName == "activate")
 											{
 												this._activateEvent.Remove(function);
 											}
@@ -355,24 +353,24 @@ namespace SVGDOM
 			((CSVGVisibleShape) this).BubbleEvents = false;
 		}
 
-		XmlNodeList IXmlNode.SelectNodes(string text1)
+		XmlNodeList IXmlNode.SelectNodes(string xpath)
 		{
-			return this.SelectNodes(text1);
+			return this.SelectNodes(xpath);
 		}
 
-		XmlNodeList IXmlNode.SelectNodes(string text1, XmlNamespaceManager manager1)
+		XmlNodeList IXmlNode.SelectNodes(string xpath, XmlNamespaceManager nsmgr)
 		{
-			return this.SelectNodes(text1, manager1);
+			return this.SelectNodes(xpath, nsmgr);
 		}
 
-		XmlNode IXmlNode.SelectSingleNode(string text1)
+		XmlNode IXmlNode.SelectSingleNode(string xpath)
 		{
-			return this.SelectSingleNode(text1);
+			return this.SelectSingleNode(xpath);
 		}
 
-		XmlNode IXmlNode.SelectSingleNode(string text1, XmlNamespaceManager manager1)
+		XmlNode IXmlNode.SelectSingleNode(string xpath, XmlNamespaceManager nsmgr)
 		{
-			return this.SelectSingleNode(text1, manager1);
+			return this.SelectSingleNode(xpath, nsmgr);
 		}
 		internal XmlNode ShadowDomParentNode
 		{
