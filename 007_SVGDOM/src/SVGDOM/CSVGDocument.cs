@@ -345,7 +345,7 @@ namespace SVGDOM
 					tempName = MiscWeb.CacheURL(tempName, _proxyUrl, _proxyUserName, _proxyPassword);
 					blTempFile = true; 
 				}
-				Stream s = new GZipInputStream((Stream) File.OpenRead(tempName));
+				Stream s = new GZipInputStream(File.OpenRead(tempName));
 				MemoryStream mems = new MemoryStream();
 				int size = 2048;
 				byte[] b = new byte[2048];
@@ -416,9 +416,9 @@ namespace SVGDOM
 				Css2Xsl.Initialize(this);
 				IXPathNavigable styleSheet = Css2Xsl.CreateXSL();
 				XslTransform t = new XslTransform();
-				t.Load((IXPathNavigable) styleSheet, null, null);
+				t.Load(styleSheet, null, null);
 				Stream outXslt = new MemoryStream();
-				t.Transform((IXPathNavigable) this, null, outXslt, null);
+				t.Transform(this, null, outXslt, null);
 				outXslt.Seek(0, SeekOrigin.Begin);
 				this._rootElement = null; 
 				this.elementIdHashTable.Clear();
@@ -430,7 +430,7 @@ namespace SVGDOM
 				XslTransform t = new XslTransform();
 				t.Load(_xslTransformPath);
 				Stream outXslt = new MemoryStream();
-				t.Transform((IXPathNavigable) this, null, outXslt, null);
+				t.Transform(this, null, outXslt, null);
 				outXslt.Seek(0, SeekOrigin.Begin);
 				this._rootElement = null; 
 				this.elementIdHashTable.Clear();
@@ -504,9 +504,9 @@ namespace SVGDOM
 				Css2Xsl.Initialize(this);
 				IXPathNavigable styleSheet = Css2Xsl.CreateXSL();
 				XslTransform t = new XslTransform();
-				t.Load((IXPathNavigable) styleSheet, null, null);
+				t.Load(styleSheet, null, null);
 				Stream outXslt = new MemoryStream();
-				t.Transform((IXPathNavigable) this, null, outXslt, null);
+				t.Transform(this, null, outXslt, null);
 				outXslt.Seek(0, SeekOrigin.Begin);
 				this._rootElement = null; 
 				this.elementIdHashTable.Clear();
@@ -518,7 +518,7 @@ namespace SVGDOM
 				XslTransform t = new XslTransform();
 				t.Load(_xslTransformPath);
 				Stream outXslt = new MemoryStream();
-				t.Transform((IXPathNavigable) this, null, outXslt, null);
+				t.Transform(this, null, outXslt, null);
 				outXslt.Seek(0, SeekOrigin.Begin);
 				this._rootElement = null; 
 				this.elementIdHashTable.Clear();
