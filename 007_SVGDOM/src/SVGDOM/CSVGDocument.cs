@@ -964,25 +964,25 @@ namespace SVGDOM
 			}
 		}
 		 
-		XmlAttribute DOM.IXmlDocument.CreateAttribute(string a)
+		XmlAttribute DOM.IXmlDocument.CreateAttribute(string Name)
 		{
-			return this.CreateAttribute(a);
+			return this.CreateAttribute(Name);
 		}
 		
 
-		XmlAttribute DOM.IXmlDocument.CreateAttribute(string a, string b)
+		XmlAttribute DOM.IXmlDocument.CreateAttribute(string qualifiedName, string namespaceURI)
 		{
-			return this.CreateAttribute(a,b);
+			return this.CreateAttribute(qualifiedName,namespaceURI);
 		}
 
-		XmlElement DOM.IXmlDocument.CreateElement(string a)
+		XmlElement DOM.IXmlDocument.CreateElement(string Name)
 		{
-			return base.CreateElement(a);
+			return base.CreateElement(Name);
 		}
 
-		XmlElement DOM.IXmlDocument.CreateElement(string a, string b)
+		XmlElement DOM.IXmlDocument.CreateElement(string qualifiedName, string namespaceURI)
 		{
-			return base.CreateElement(a,b);
+			return base.CreateElement(qualifiedName,namespaceURI);
 		}
 
 		XmlElement DOM.IXmlDocument.DocumentElement
@@ -1030,25 +1030,25 @@ namespace SVGDOM
 
 
 
-		XmlNodeList DOM.IXmlNode.SelectNodes(string a)
+		XmlNodeList DOM.IXmlNode.SelectNodes(string xpath)
 		{
-			return this.SelectNodes(a);
+			return this.SelectNodes(xpath);
 		}
 		
-		XmlNodeList DOM.IXmlNode.SelectNodes(string a, XmlNamespaceManager b)
+		XmlNodeList DOM.IXmlNode.SelectNodes(string xpath, XmlNamespaceManager nsmgr)
 		{
-			return this.SelectNodes(a, b);
+			return this.SelectNodes(xpath, nsmgr);
 		}
 
-		XmlNode DOM.IXmlNode.SelectSingleNode(string a)
+		XmlNode DOM.IXmlNode.SelectSingleNode(string xpath)
 		{
-			return this.SelectSingleNode(a);
+			return this.SelectSingleNode(xpath);
 		}
 
 
-		XmlNode DOM.IXmlNode.SelectSingleNode(string a, XmlNamespaceManager b)
+		XmlNode DOM.IXmlNode.SelectSingleNode(string xpath, XmlNamespaceManager nsmgr)
 		{
-			return this.SelectSingleNode(a,b);
+			return this.SelectSingleNode(xpath,nsmgr);
 		}
 
 		#endregion
