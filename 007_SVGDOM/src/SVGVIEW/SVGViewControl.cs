@@ -1551,65 +1551,53 @@ namespace SVGVIEW
          switch (GetScrollRegion()) {
             case PanRegion.PanEast:
             {
-               SVGDOM.ISvgRect rect7 = _SVGRootElement.viewBox.animVal;
-               rect7.x += (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.x += (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanEast;
                break;
             }
             case PanRegion.PanWest:
             {
-               SVGDOM.ISvgRect rect6 = _SVGRootElement.viewBox.animVal;
-               rect6.x -= (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.x -= (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanWest;
                break;
             }
             case PanRegion.PanNorth:
             {
-               SVGDOM.ISvgRect rect3 = _SVGRootElement.viewBox.animVal;
-               rect3.y -= (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.y -= (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanNorth;
                break;
             }
             case PanRegion.PanSouth:
             {
-               SVGDOM.ISvgRect rect2 = _SVGRootElement.viewBox.animVal;
-               rect2.y += (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.y += (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanSouth;
                break;
             }
             case PanRegion.PanNorthEast:
             {
-               SVGDOM.ISvgRect rect10 = _SVGRootElement.viewBox.animVal;
-               rect10.x += (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
-               SVGDOM.ISvgRect rect5 = _SVGRootElement.viewBox.animVal;
-               rect5.y -= (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.x += (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.y -= (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanNE;
                break;
             }
             case PanRegion.PanNorthWest:
             {
-               SVGDOM.ISvgRect rect8 = _SVGRootElement.viewBox.animVal;
-               rect8.y -= (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
-               SVGDOM.ISvgRect rect12 = _SVGRootElement.viewBox.animVal;
-               rect12.x -= (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.y -= (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.x -= (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanNW;
                break;
             }
             case PanRegion.PanSouthEast:
             {
-               SVGDOM.ISvgRect rect4 = _SVGRootElement.viewBox.animVal;
-               rect4.y += (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
-               SVGDOM.ISvgRect rect9 = _SVGRootElement.viewBox.animVal;
-               rect9.x += (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.y += (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.x += (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanSE;
                break;
             }
             case PanRegion.PanSouthWest:
             {
-               SVGDOM.ISvgRect rect2 = _SVGRootElement.viewBox.animVal;
-               rect2.y += (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
-               SVGDOM.ISvgRect rect1 = _SVGRootElement.viewBox.animVal;
-               rect1.x -= (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.y += (_SVGRootElement.viewBox.animVal.height * viewportperscroll);
+               _SVGRootElement.viewBox.animVal.x -= (_SVGRootElement.viewBox.animVal.width * viewportperscroll);
                System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.PanSW;
                break;
             }
