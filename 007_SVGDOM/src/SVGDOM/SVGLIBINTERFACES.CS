@@ -27,8 +27,7 @@ namespace SVGDOM
         {
             try
             {
-                string str;
-                if (((str = attrName) != null) && (str == "rate"))
+                if ((attrName != null) && (attrName == "rate"))
                 {
                     this._rate = CSVGParse.ExtractTimeValues(attrValue) * 1000f;
                 }
@@ -53,10 +52,10 @@ namespace SVGDOM
         protected string ResolveValue(XmlElement elem, string attribute)
         {
             string retVal = "";
-            CSVGElement styl = elem as CSVGElement;
-            if (styl != null)
+            CSVGElement element = elem as CSVGElement;
+            if (element != null)
             {
-                styl.GetRuntimeProperty(attribute, ref retVal);
+                element.GetRuntimeProperty(attribute, ref retVal);
                 return retVal;
             }
             return elem.GetAttribute(attribute);
@@ -96,7 +95,7 @@ namespace SVGDOM
         private ISvgAnimatedString _method;
         private ISvgAnimatedString _type;
         private ISvgAnimatedString _url ;
-        private Assembly _ass;
+        private Assembly _assembly;
 
         public CAssemblyCall(string prefix, string localName, string namespaceURI, XmlDocument doc):base(prefix, localName, namespaceURI, doc)
         {
@@ -110,14 +109,13 @@ namespace SVGDOM
             SVGResult result;
             try
             {
-                string str;
-                if ((str = attrName) != null)
+                if (attrName != null)
                 {
-                    if (!(str == "url"))
+                    if (!(attrName == "url"))
                     {
-                        if (!(str == "method"))
+                        if (!(attrName == "method"))
                         {
-                            if (str == "type")
+                            if (attrName == "type")
                             {
                                 this.type.baseVal = attrValue;
                                 return SVGResult.OK;
@@ -172,7 +170,7 @@ namespace SVGDOM
                 {
                     this.url.animVal = MiscWeb.CacheURL(this.url.animVal, cdoc.proxyUrl, cdoc.proxyUserName, cdoc.proxyPassword);
                 }
-                this._ass = Assembly.LoadFrom(this.url.animVal);
+                this._assembly = Assembly.LoadFrom(this.url.animVal);
             }
         }
 
@@ -183,7 +181,7 @@ namespace SVGDOM
                 return "";
             }
             this._lastUpdate = Environment.TickCount - this._lastUpdateTickCount;
-            if (((float)this._lastUpdate) < this._rate)
+            if (this._lastUpdate < this._rate)
             {
                 return null;
             }
@@ -191,13 +189,13 @@ namespace SVGDOM
             string retval = "";
             try
             {
-                XmlNodeList nds = this.GetElementsByTagName("ac:parameter");
-                object[] parameters = new object[nds.Count];
-                for (int cnt = 0; cnt < nds.Count; cnt++)
+                XmlNodeList parameterNodes = this.GetElementsByTagName("ac:parameter");
+                object[] parameters = new object[parameterNodes.Count];
+                for (int i = 0; i < parameterNodes.Count; i++)
                 {
-                    parameters[cnt] = nds.Item(cnt).InnerText;
+                    parameters[i] = parameterNodes.Item(i).InnerText;
                 }
-                Type type = this._ass.GetType(this.type.animVal);
+                Type type = this._assembly.GetType(this.type.animVal);
                 type.ToString();
                 MethodInfo meth = type.GetMethod(this.method.animVal);
                 retval = Convert.ToString(meth.Invoke(0, parameters));
