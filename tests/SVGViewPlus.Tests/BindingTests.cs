@@ -74,7 +74,7 @@ public class BindingTests
         using (ViewerRun run = new ViewerRun())
         {
             run.Load(WebRequest("http://127.0.0.1:" + FreePort() + "/service/"), "xmlns:wr='urn:webrequest'");
-            // A refused connection takes under a second here; before the mend it ended the animation thread.
+            // A refused connection takes under a second here; it must not end the animation thread.
             run.Until(() => !run.View.AnimateThread1.IsAlive, 2000);
             Assert.Equal(10, run.Width("r"));
             Assert.True(run.View.AnimateThread1.IsAlive);
