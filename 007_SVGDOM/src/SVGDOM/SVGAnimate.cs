@@ -84,10 +84,10 @@ namespace SVGDOM
 		public bool HandleLoadNode(string attributeName, string attributeValue)
 		{
 			bool result = false;
-			int num = this.FindIndex(attributeName);
-			if (num > -1)
+			int index = this.FindIndex(attributeName);
+			if (index > -1)
 			{
-				AnimatedAttributeEntry animatedAttributeEntry = this.AnimatedAttributeList[num] as AnimatedAttributeEntry;
+				AnimatedAttributeEntry animatedAttributeEntry = this.AnimatedAttributeList[index] as AnimatedAttributeEntry;
 				(animatedAttributeEntry.m_AnimatedAttibute as ISvgAnimatedAttribute).HandleLoadNode(attributeValue);
 				result = true;
 			}
@@ -96,10 +96,10 @@ namespace SVGDOM
 		public bool HandleNodeChange(string attributeName, string attributeValue)
 		{
 			bool result = false;
-			int num = this.FindIndex(attributeName);
-			if (num > -1)
+			int index = this.FindIndex(attributeName);
+			if (index > -1)
 			{
-				AnimatedAttributeEntry animatedAttributeEntry = this.AnimatedAttributeList[num] as AnimatedAttributeEntry;
+				AnimatedAttributeEntry animatedAttributeEntry = this.AnimatedAttributeList[index] as AnimatedAttributeEntry;
 				(animatedAttributeEntry.m_AnimatedAttibute as ISvgAnimatedAttribute).HandleNodeChange(attributeValue);
 				result = true;
 			}
@@ -586,18 +586,18 @@ namespace SVGDOM
 		{
 			ISvgTransformable svgTransformable = this.targetElement as ISvgTransformable;
 			((CSVGDocument)base.OwnerDocument).dirtyElementList.Add(this.targetElement);
-			ulong num = 0;
+			ulong index = 0;
 			// Reuses the first translate already in the target's animated transform list, so
 			// repeated updates move one transform instead of stacking new ones.
-			while (num < svgTransformable.transform.animVal.numberOfItems)
+			while (index < svgTransformable.transform.animVal.numberOfItems)
 			{
-				ISvgTransform item = svgTransformable.transform.animVal.getItem(num);
+				ISvgTransform item = svgTransformable.transform.animVal.getItem(index);
 				if (item.type == SVGTransformType.SVG_TRANSFORM_TRANSLATE)
 				{
 					this._transform = (CSVGTransform)item;
 					break;
 				}
-				num++;
+				index++;
 			}
 			if (this._transform == null)
 			{
@@ -623,18 +623,18 @@ namespace SVGDOM
 					// -90..90 degrees, so a negative X slope adds 180 to point along the direction
 					// of travel. A zero X slope with zero Y slope divides 0 by 0 and gives NaN,
 					// which is passed on to setRotate.
-					float num2 = (float)MiscMath.AtanInDegrees((double)(this._slopeY / this._slopeX));
+					float angle = (float)MiscMath.AtanInDegrees((double)(this._slopeY / this._slopeX));
 					if ((this._slopeY > 0f && this._slopeX < 0f) || (this._slopeY <= 0f && this._slopeX < 0f))
 					{
-						num2 += 180f;
+						angle += 180f;
 					}
 					if (this._motionRotationType == animateMotionRotationType.ANIMATE_MOTION_ROTATION_AUTOREVERSE)
 					{
 						// "auto-reverse" turns the element a further half-turn so it faces
 						// backwards along the path.
-						num2 += 180f;
+						angle += 180f;
 					}
-					this._transform.setRotate(num2, 0f, 0f);
+					this._transform.setRotate(angle, 0f, 0f);
 					break;
 				}
 				case animateMotionRotationType.ANIMATE_MOTION_ROTATION_ANGLE:
@@ -667,64 +667,64 @@ namespace SVGDOM
 		/// </summary>
 		private void InterpolatePoints()
 		{
-			int num = this._graphicspath.PathPoints.Length;
-			float num2 = 0f;
-			float num3 = 0f;
-			float num4 = 0f;
+			int pointCount = this._graphicspath.PathPoints.Length;
+			float length = 0f;
+			float dx = 0f;
+			float dy = 0f;
 			for (int i = 0; i < this._graphicspath.PathPoints.Length - 1; i++)
 			{
-				num3 = Math.Abs(this._graphicspath.PathPoints[i + 1].X - this._graphicspath.PathPoints[i].X);
-				num4 = Math.Abs(this._graphicspath.PathPoints[i + 1].Y - this._graphicspath.PathPoints[i].Y);
-				num2 += (float)Math.Sqrt((double)(num3 * num3 + num4 * num4));
+				dx = Math.Abs(this._graphicspath.PathPoints[i + 1].X - this._graphicspath.PathPoints[i].X);
+				dy = Math.Abs(this._graphicspath.PathPoints[i + 1].Y - this._graphicspath.PathPoints[i].Y);
+				length += (float)Math.Sqrt((double)(dx * dx + dy * dy));
 			}
-			float num5 = 0f;
+			float stepLength = 0f;
 
 			// At least 100 samples; a path with more than 100 points gets its point count plus 10,
 			// so every segment gets at least one sample. For example, 250 points give 260 samples.
-			int num6 = 100;
-			if (num > num6)
+			int sampleCount = 100;
+			if (pointCount > sampleCount)
 			{
-				num6 = num + 10;
+				sampleCount = pointCount + 10;
 			}
 			// Step length is total path length divided by the sample count; a 100-unit path with
 			// 100 samples steps 1 unit.
-			num5 = num2 / (float)num6;
-			this._floatValues = new PointF[num6];
+			stepLength = length / (float)sampleCount;
+			this._floatValues = new PointF[sampleCount];
 			this._floatValues[0].X = this._graphicspath.PathPoints[0].X;
 			this._floatValues[0].Y = this._graphicspath.PathPoints[0].Y;
-			int num7 = 1;
-			float num8 = 0f;
-			float num9 = 0f;
-			bool flag = true;
-			float num10 = 0f;
-			float num11 = 0f;
-			for (int i = 1; i < num6; i++)
+			int pointIndex = 1;
+			float segmentDx = 0f;
+			float segmentDy = 0f;
+			bool newSegment = true;
+			float walked = 0f;
+			float stepFraction = 0f;
+			for (int i = 1; i < sampleCount; i++)
 			{
-				if (flag)
+				if (newSegment)
 				{
-					num8 = this._graphicspath.PathPoints[num7].X - this._graphicspath.PathPoints[num7 - 1].X;
-					num9 = this._graphicspath.PathPoints[num7].Y - this._graphicspath.PathPoints[num7 - 1].Y;
-					num2 = (float)Math.Sqrt((double)(num8 * num8 + num9 * num9));
+					segmentDx = this._graphicspath.PathPoints[pointIndex].X - this._graphicspath.PathPoints[pointIndex - 1].X;
+					segmentDy = this._graphicspath.PathPoints[pointIndex].Y - this._graphicspath.PathPoints[pointIndex - 1].Y;
+					length = (float)Math.Sqrt((double)(segmentDx * segmentDx + segmentDy * segmentDy));
 					// Fraction of the current segment covered by one step; a zero-length segment
 					// divides by zero here.
-					num11 = num5 / num2;
+					stepFraction = stepLength / length;
 				}
-				num10 += num5;
+				walked += stepLength;
 				// Once the distance walked passes the segment length, the sample snaps to the
 				// segment's end point and the walk moves on to the next segment, dropping any
 				// leftover distance.
-				if (num10 > num2)
+				if (walked > length)
 				{
-					this._floatValues[i].X = this._graphicspath.PathPoints[num7].X;
-					this._floatValues[i].Y = this._graphicspath.PathPoints[num7].Y;
-					num10 = 0f;
-					num7++;
-					flag = true;
+					this._floatValues[i].X = this._graphicspath.PathPoints[pointIndex].X;
+					this._floatValues[i].Y = this._graphicspath.PathPoints[pointIndex].Y;
+					walked = 0f;
+					pointIndex++;
+					newSegment = true;
 				}
 				else
 				{
-					this._floatValues[i].X = this._floatValues[i - 1].X + num8 * num11;
-					this._floatValues[i].Y = this._floatValues[i - 1].Y + num9 * num11;
+					this._floatValues[i].X = this._floatValues[i - 1].X + segmentDx * stepFraction;
+					this._floatValues[i].Y = this._floatValues[i - 1].Y + segmentDy * stepFraction;
 				}
 			}
 			// The last sample is forced onto the path's end point, so rounding along the way never
@@ -862,12 +862,12 @@ namespace SVGDOM
 				// Values are read as X,Y pairs; an odd trailing number is dropped. For example, "0
 				// 0 10 20 5" gives two points.
 				this._floatValues = new PointF[stringCollection.Count / 2];
-				int num = 0;
+				int pointIndex = 0;
 				for (int i = 0; i + 1 < stringCollection.Count; i++, i++)
 				{
-					this._floatValues[num].X = System.Convert.ToSingle(stringCollection[i], System.Globalization.CultureInfo.InvariantCulture);
-					this._floatValues[num].Y = System.Convert.ToSingle(stringCollection[i + 1], System.Globalization.CultureInfo.InvariantCulture);
-					num++;
+					this._floatValues[pointIndex].X = System.Convert.ToSingle(stringCollection[i], System.Globalization.CultureInfo.InvariantCulture);
+					this._floatValues[pointIndex].Y = System.Convert.ToSingle(stringCollection[i + 1], System.Globalization.CultureInfo.InvariantCulture);
+					pointIndex++;
 				}
 			}
 			if (base.HasAttribute("keyTimes") && this._floatValues != null)
@@ -889,28 +889,28 @@ namespace SVGDOM
 			}
 			// getCurrentTime is in seconds and is scaled to milliseconds to match _beginValue and
 			// _durationValue.
-			float num3 = this.getCurrentTime() * 1000f;
+			float timeElapsed = this.getCurrentTime() * 1000f;
 			// Before begin the animation stays active but changes nothing.
-			if (!(num3 >= this._beginValue))
+			if (!(timeElapsed >= this._beginValue))
 			{
 				return true;
 			}
 			if (!float.IsNaN(this._beginValue))
 			{
-				num3 -= this._beginValue;
+				timeElapsed -= this._beginValue;
 			}
 			// Whole durations elapsed give the iteration index, and the fractional part is the
 			// progress within the current iteration.
-			this._iterationCount = System.Convert.ToInt32(Math.Floor((double)(num3 / this._durationValue)));
-			num3 /= this._durationValue;
-			num3 -= (float)Math.Floor((double)num3);
-			float num4 = num3;
+			this._iterationCount = System.Convert.ToInt32(Math.Floor((double)(timeElapsed / this._durationValue)));
+			timeElapsed /= this._durationValue;
+			timeElapsed -= (float)Math.Floor((double)timeElapsed);
+			float progress = timeElapsed;
 			if (this.repeatCount.animVal != "indefinite" && this.repeatCount.animVal.Length != 0)
 			{
-				int num5 = (int)Math.Floor(System.Convert.ToDouble(this.repeatCount.animVal, System.Globalization.CultureInfo.InvariantCulture));
+				int repeats = (int)Math.Floor(System.Convert.ToDouble(this.repeatCount.animVal, System.Globalization.CultureInfo.InvariantCulture));
 				// When repeatCount is reached, an event-started animation stops and resets its
 				// counters so that it can be started again.
-				if (num5 == this._iterationCount || num5 < this._iterationCount)
+				if (repeats == this._iterationCount || repeats < this._iterationCount)
 				{
 					if (this._startsOnEvent)
 					{
@@ -920,15 +920,15 @@ namespace SVGDOM
 						return false;
 					}
 				}
-				if (num5 < this._iterationCount)
+				if (repeats < this._iterationCount)
 				{
 					return false;
 				}
-				if (num5 == this._iterationCount)
+				if (repeats == this._iterationCount)
 				{
 					// On the iteration equal to repeatCount the progress is held at 1, freezing
 					// the motion at its end value.
-					num4 = 1f;
+					progress = 1f;
 				}
 			}
 			switch (this._motionType)
@@ -936,14 +936,14 @@ namespace SVGDOM
 				case animateMotionType.ANIMATE_MOTION_FROM_TO:
 					// Linear from-to interpolation, offset by the accumulated value; with from 0,
 					// to 10 and progress 0.3 the result is 3.
-					this._newPointFValue.X = this._newValueAccumulator.X + this._fromValue.X + (this._toValue.X - this._fromValue.X) * num4;
-					this._newPointFValue.Y = this._newValueAccumulator.Y + this._fromValue.Y + (this._toValue.Y - this._fromValue.Y) * num4;
+					this._newPointFValue.X = this._newValueAccumulator.X + this._fromValue.X + (this._toValue.X - this._fromValue.X) * progress;
+					this._newPointFValue.Y = this._newValueAccumulator.Y + this._fromValue.Y + (this._toValue.Y - this._fromValue.Y) * progress;
 					break;
 				case animateMotionType.ANIMATE_MOTION_VALUES:
-					this.SetNewValueFromValueList(num4, this._floatValues);
+					this.SetNewValueFromValueList(progress, this._floatValues);
 					break;
 				case animateMotionType.ANIMATE_MOTION_PATH:
-					this.SetNewValueFromValueList(num4, this._floatValues);
+					this.SetNewValueFromValueList(progress, this._floatValues);
 					break;
 			}
 			this.ApplyNewValuesToTarget();
@@ -988,10 +988,10 @@ namespace SVGDOM
 			ISvgTransformable svgTransformable = this.targetElement as ISvgTransformable;
 			if (svgTransformable != null)
 			{
-				ulong num = 0;
-				while (num < svgTransformable.transform.animVal.numberOfItems)
+				ulong index = 0;
+				while (index < svgTransformable.transform.animVal.numberOfItems)
 				{
-					ISvgTransform item = svgTransformable.transform.animVal.getItem(num);
+					ISvgTransform item = svgTransformable.transform.animVal.getItem(index);
 					if (this._transformType.animVal == "scale" && item.type == SVGTransformType.SVG_TRANSFORM_SCALE)
 					{
 						this._transform = (CSVGTransform)item;
@@ -1012,7 +1012,7 @@ namespace SVGDOM
 					{
 						this._transform = (CSVGTransform)item;
 					}
-					num++;
+					index++;
 				}
 				if (this._transform == null)
 				{
