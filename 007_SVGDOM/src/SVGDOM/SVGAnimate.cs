@@ -737,8 +737,7 @@ namespace SVGDOM
 			SVGResult result;
 			try
 			{
-				string a = attrName;
-				if (a == "path")
+				if (attrName == "path")
 				{
 					this._pathSegList = new CSVGPathSegList();
 					// An empty path attribute leaves an empty segment list rather than parsing.
@@ -748,7 +747,7 @@ namespace SVGDOM
 					}
 					result = SVGResult.OK;
 				}
-				else if (a == "rotate")
+				else if (attrName == "rotate")
 				{
 					this._rotate = new CSVGAnimatedString();
 					this._rotate.baseVal = attrValue;
@@ -1027,8 +1026,7 @@ namespace SVGDOM
 		{
 			try
 			{
-				string a = attrName;
-				if (a != null && a == "type")
+				if (attrName != null && attrName == "type")
 				{
 					this._transformType.baseVal = attrValue;
 				}
@@ -1096,30 +1094,27 @@ namespace SVGDOM
 			{
 				((CSVGDocument)base.OwnerDocument).dirtyElementList.Add(this.targetElement);
 				this._transform.Reset();
-				string text = this._transformType.animVal;
-				string a;
-				if (text != null)
+				if (this._transformType.animVal != null)
 				{
-					if (!(a = text).Equals("rotate"))
+					if (!this._transformType.animVal.Equals("rotate"))
 					{
-						if (a.Equals("scale"))
+						if (this._transformType.animVal.Equals("scale"))
 						{
 							// Scale uses the one value for both axes.
 							this._transform.setScale((float)this._newValue, (float)this._newValue);
 						}
-						else if (a.Equals("skewX"))
+						else if (this._transformType.animVal.Equals("skewX"))
 						{
 							this._transform.setSkewX((float)this._newValue);
 						}
-						else if (a.Equals("skewY"))
+						else if (this._transformType.animVal.Equals("skewY"))
 						{
 							this._transform.setSkewY((float)this._newValue);
 						}
-						else if (a.Equals("translate"))
+						else if (this._transformType.animVal.Equals("translate"))
 						{
 							PointF pointF = (PointF)this._newValue;
-							PointF pointF2 = (PointF)this._newValue;
-							this._transform.setTranslate(pointF.X, pointF2.Y);
+							this._transform.setTranslate(pointF.X, pointF.Y);
 						}
 					}
 					else
