@@ -33,17 +33,17 @@ namespace SVGDOM
 				{
 					// Only the red, green and blue channels are kept; alpha is dropped.
 					Color color = MiscGraphics.ColorFromString(attributeValue, 1f);
-					this._fromValueR = (float)color.R;
-					this._fromValueG = (float)color.G;
-					this._fromValueB = (float)color.B;
+					this._fromValueR = color.R;
+					this._fromValueG = color.G;
+					this._fromValueB = color.B;
 					break;
 				}
 				case "to":
 				{
 					Color color2 = MiscGraphics.ColorFromString(attributeValue, 1f);
-					this._toValueR = (float)color2.R;
-					this._toValueG = (float)color2.G;
-					this._toValueB = (float)color2.B;
+					this._toValueR = color2.R;
+					this._toValueG = color2.G;
+					this._toValueB = color2.B;
 					break;
 				}
 				default:
@@ -623,7 +623,7 @@ namespace SVGDOM
 					// -90..90 degrees, so a negative X slope adds 180 to point along the direction
 					// of travel. A zero X slope with zero Y slope divides 0 by 0 and gives NaN,
 					// which is passed on to setRotate.
-					float angle = (float)MiscMath.AtanInDegrees((double)(this._slopeY / this._slopeX));
+					float angle = (float)MiscMath.AtanInDegrees(this._slopeY / this._slopeX);
 					if ((this._slopeY > 0f && this._slopeX < 0f) || (this._slopeY <= 0f && this._slopeX < 0f))
 					{
 						angle += 180f;
@@ -675,7 +675,7 @@ namespace SVGDOM
 			{
 				dx = Math.Abs(this._graphicspath.PathPoints[i + 1].X - this._graphicspath.PathPoints[i].X);
 				dy = Math.Abs(this._graphicspath.PathPoints[i + 1].Y - this._graphicspath.PathPoints[i].Y);
-				length += (float)Math.Sqrt((double)(dx * dx + dy * dy));
+				length += (float)Math.Sqrt(dx * dx + dy * dy);
 			}
 			float stepLength = 0f;
 
@@ -688,7 +688,7 @@ namespace SVGDOM
 			}
 			// Step length is total path length divided by the sample count; a 100-unit path with
 			// 100 samples steps 1 unit.
-			stepLength = length / (float)sampleCount;
+			stepLength = length / sampleCount;
 			this._floatValues = new PointF[sampleCount];
 			this._floatValues[0].X = this._graphicspath.PathPoints[0].X;
 			this._floatValues[0].Y = this._graphicspath.PathPoints[0].Y;
@@ -704,7 +704,7 @@ namespace SVGDOM
 				{
 					segmentDx = this._graphicspath.PathPoints[pointIndex].X - this._graphicspath.PathPoints[pointIndex - 1].X;
 					segmentDy = this._graphicspath.PathPoints[pointIndex].Y - this._graphicspath.PathPoints[pointIndex - 1].Y;
-					length = (float)Math.Sqrt((double)(segmentDx * segmentDx + segmentDy * segmentDy));
+					length = (float)Math.Sqrt(segmentDx * segmentDx + segmentDy * segmentDy);
 					// Fraction of the current segment covered by one step; a zero-length segment
 					// divides by zero here.
 					stepFraction = stepLength / length;
@@ -900,9 +900,9 @@ namespace SVGDOM
 			}
 			// Whole durations elapsed give the iteration index, and the fractional part is the
 			// progress within the current iteration.
-			this._iterationCount = System.Convert.ToInt32(Math.Floor((double)(timeElapsed / this._durationValue)));
+			this._iterationCount = System.Convert.ToInt32(Math.Floor(timeElapsed / this._durationValue));
 			timeElapsed /= this._durationValue;
-			timeElapsed -= (float)Math.Floor((double)timeElapsed);
+			timeElapsed -= (float)Math.Floor(timeElapsed);
 			float progress = timeElapsed;
 			if (this.repeatCount.animVal != "indefinite" && this.repeatCount.animVal.Length != 0)
 			{
