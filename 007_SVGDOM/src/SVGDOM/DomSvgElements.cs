@@ -43,44 +43,36 @@ namespace SVGDOM
 		internal override bool GetRuntimeProperty(string propertyName,
 			ref string propertyValue)
 		{
-			bool flag;
 			if (!base.GetRuntimeProperty(propertyName, ref propertyValue))
 			{
-				string str = propertyName;
-				if (str != null)
+				if (propertyName != null)
 				{
-					if (str == "x" && this._x != null)
+					if (propertyName == "x" && this._x != null)
 					{
 						// The x, y, width and height fields stay null until their attribute is
 						// loaded, so one that was never set is not reported.
 						propertyValue = this._x.animVal.value.ToString();
-						flag = true;
-						return flag;
+						return true;
 					}
-					else if (str == "y" && this._y != null)
+					else if (propertyName == "y" && this._y != null)
 					{
 						propertyValue = this._y.animVal.value.ToString();
-						flag = true;
-						return flag;
+						return true;
 					}
-					else if (str == "width" && this._width != null)
+					else if (propertyName == "width" && this._width != null)
 					{
 						propertyValue = this._width.animVal.value.ToString();
-						flag = true;
-						return flag;
+						return true;
 					}
-					else if (str == "height" && this._height != null)
+					else if (propertyName == "height" && this._height != null)
 					{
 						propertyValue = this._height.animVal.value.ToString();
-						flag = true;
-						return flag;
+						return true;
 					}
 				}
-				flag = false;
-				return flag;
+				return false;
 			}
-			flag = true;
-			return flag;
+			return true;
 		}
 
 		internal override SVGResult LoadSVGElementFromXMLNode(string attrName,
@@ -90,10 +82,9 @@ namespace SVGDOM
 			SVGResult base_LoadSVGElementFromXMLNode;
 			try
 			{
-				string str = attrName;
-				if (str != null)
+				if (attrName != null)
 				{
-					if (str == "x")
+					if (attrName == "x")
 					{
 						// Each length is created new on every load, so a repeated attribute
 						// replaces the earlier value instead of merging with it.
@@ -102,28 +93,28 @@ namespace SVGDOM
 						this._x.baseVal.valueAsString = attrValue;
 						return SVGResult.OK;
 					}
-					else if (str == "y")
+					else if (attrName == "y")
 					{
 						this._y = new CSVGAnimatedLength(this._ownerSVGElement,
 							SVGOrientation.SVG_ORIENTATION_Y);
 						this._y.baseVal.valueAsString = attrValue;
 						return SVGResult.OK;
 					}
-					else if (str == "width")
+					else if (attrName == "width")
 					{
 						this._width = new CSVGAnimatedLength(this._ownerSVGElement,
 							SVGOrientation.SVG_ORIENTATION_X);
 						this._width.baseVal.valueAsString = attrValue;
 						return SVGResult.OK;
 					}
-					else if (str == "height")
+					else if (attrName == "height")
 					{
 						this._height = new CSVGAnimatedLength(this._ownerSVGElement,
 							SVGOrientation.SVG_ORIENTATION_Y);
 						this._height.baseVal.valueAsString = attrValue;
 						return SVGResult.OK;
 					}
-					else if (str == "patternTransform")
+					else if (attrName == "patternTransform")
 					{
 						// "patternTransform" is read into the element's own transform list, so it
 						// acts like a plain transform on this element.
@@ -131,7 +122,7 @@ namespace SVGDOM
 							this._transform.baseVal as CSVGTransformList);
 						return SVGResult.OK;
 					}
-					else if (str == "viewBox")
+					else if (attrName == "viewBox")
 					{
 						strs = CSVGParse.StringListFromString(attrValue);
 						// A viewBox is applied only when it has exactly four numbers; any other
@@ -161,10 +152,9 @@ namespace SVGDOM
 			string attributeValue)
 		{
 			base.LoadValueOnNodeChange(attributeName, attributeValue);
-		    string str = attributeName;
-			if (str != null)
+			if (attributeName != null)
 			{
-				if (str == "x")
+				if (attributeName == "x")
 				{
 					// Animated values are parsed as lengths, as on load, so unit suffixes such as
 					// "px" are taken.
@@ -172,19 +162,19 @@ namespace SVGDOM
 						this._x = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_X);
 					this._x.animVal.valueAsString = attributeValue;
 				}
-				else if (str == "y")
+				else if (attributeName == "y")
 				{
 					if (this._y == null)
 						this._y = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_Y);
 					this._y.animVal.valueAsString = attributeValue;
 				}
-				else if (str == "width")
+				else if (attributeName == "width")
 				{
 					if (this._width == null)
 						this._width = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_X);
 					this._width.animVal.valueAsString = attributeValue;
 				}
-				else if (str == "height")
+				else if (attributeName == "height")
 				{
 					if (this._height == null)
 						this._height = new CSVGAnimatedLength(this._ownerSVGElement, SVGOrientation.SVG_ORIENTATION_Y);
@@ -469,9 +459,7 @@ namespace SVGDOM
 
 		public char getChar(ulong charnum)
 		{
-			char chr;
-			chr = ' ';
-			return chr;
+			return ' ';
 		}
 
 		public long getCharNumAtPosition(ISvgPoint point)
@@ -573,34 +561,33 @@ namespace SVGDOM
 			SVGResult base_LoadSVGElementFromXMLNode;
 			try
 			{
-				string str = attrName;
-				if (str != null)
+				if (attrName != null)
 				{
-					if (str == "x")
+					if (attrName == "x")
 					{
 						this.LoadPositions(attrValue, this._x.baseVal,
 							SVGOrientation.SVG_ORIENTATION_X);
 						return SVGResult.OK;
 					}
-					else if (str == "y")
+					else if (attrName == "y")
 					{
 						this.LoadPositions(attrValue, this._y.baseVal,
 							SVGOrientation.SVG_ORIENTATION_Y);
 						return SVGResult.OK;
 					}
-					else if (str == "dx")
+					else if (attrName == "dx")
 					{
 						this.LoadPositions(attrValue, this._dx.baseVal,
 							SVGOrientation.SVG_ORIENTATION_X);
 						return SVGResult.OK;
 					}
-					else if (str == "dy")
+					else if (attrName == "dy")
 					{
 						this.LoadPositions(attrValue, this._dy.baseVal,
 							SVGOrientation.SVG_ORIENTATION_Y);
 						return SVGResult.OK;
 					}
-					else if (str == "baseline-shift")
+					else if (attrName == "baseline-shift")
 					{
 						// Only the base value is set; the animated value is filled from it by
 						// Reset.
@@ -608,7 +595,7 @@ namespace SVGDOM
 						this._baselineShift.baseVal = attrValue;
 						return SVGResult.OK;
 					}
-                    else if (str == "href" || str == "xlink:href")
+                    else if (attrName == "href" || attrName == "xlink:href")
                     {
                         this._href.baseVal = attrValue;
                         return SVGResult.OK;
@@ -629,10 +616,9 @@ namespace SVGDOM
 			string attributeValue)
 		{
 			base.LoadValueOnNodeChange(attributeName, attributeValue);
-			string str = attributeName;
-			if (str != null)
+			if (attributeName != null)
 			{
-				if (str == "x")
+				if (attributeName == "x")
 				{
 					// A change to x or y starts a new path and restarts character numbering, so
 					// earlier glyph geometry is thrown away.
@@ -655,7 +641,7 @@ namespace SVGDOM
 							getItem((ulong)0).value;
 					}
 				}
-				else if (str == "y")
+				else if (attributeName == "y")
 				{
 					this._graphicsPath = new GraphicsPath();
 					this._graphicsPath.FillMode = FillMode.Winding;
@@ -680,8 +666,6 @@ namespace SVGDOM
 
 		public override bool PointInElement(PointF pt)
 		{
-			bool flag;
-			bool flag1;
 			pt = this.TransformPoint(pt);
 			// The point is hit-tested in element space; a text element also checks its tspan
 			// children with that same transformed point.
@@ -700,9 +684,7 @@ namespace SVGDOM
 					{
 						continue;
 					}
-					flag1 = true;
-					flag = flag1;
-					return flag;
+					return true;
 				}
 			}
 			return false;
