@@ -79,7 +79,7 @@ namespace SVGDOM
 			string attrValue)
 		{
 			StringCollection strs;
-			SVGResult base_LoadSVGElementFromXMLNode;
+			SVGResult result;
 			try
 			{
 				if (attrName != null)
@@ -137,15 +137,15 @@ namespace SVGDOM
 						return SVGResult.OK;
 					}
 				}
-				base_LoadSVGElementFromXMLNode = base.LoadSVGElementFromXMLNode
+				result = base.LoadSVGElementFromXMLNode
 					(attrName, attrValue);
 			}
 			catch (Exception exception)
 			{
 				 this.LastException = exception;
-				 base_LoadSVGElementFromXMLNode = SVGResult.Exception;
+				 result = SVGResult.Exception;
 			}
-			return base_LoadSVGElementFromXMLNode;
+			return result;
 		}
 
 		internal override bool LoadValueOnNodeChange(string attributeName,
@@ -415,10 +415,10 @@ namespace SVGDOM
 					{
 						// A percentage scales the font size. Example: "50%" with FontSize 20 gives
 						// 0.5 * -1 * 20 = -10, raising text by 10.
-						float single = Convert.ToSingle
+						float shiftFactor = Convert.ToSingle
                             (this._baselineShift.m_animVal.Replace("%", ""), CultureInfo.InvariantCulture) / 100f * 
                             -1f;
-						pointF.Y += this.FontSize * single;
+						pointF.Y += this.FontSize * shiftFactor;
 					}
 				}
 				else
@@ -542,23 +542,23 @@ namespace SVGDOM
 			SVGOrientation orientation)
 		{
 			StringCollection strs;
-			ISvgLength sVGLength;
+			ISvgLength length;
 			// Loading a position list always replaces the earlier items.
 			lengthList.clear();
 			strs = CSVGParse.StringListFromString(data);
 			foreach (string str in strs)
 			{
-				sVGLength = base.OwnerSVGElement.createSVGLength();
-				((CSVGLength)sVGLength).orientation = orientation;
-				((CSVGLength)sVGLength).valueAsString = str;
-				lengthList.appendItem(sVGLength);
+				length = base.OwnerSVGElement.createSVGLength();
+				((CSVGLength)length).orientation = orientation;
+				((CSVGLength)length).valueAsString = str;
+				lengthList.appendItem(length);
 			}
 		}
 
 		internal override SVGResult LoadSVGElementFromXMLNode(string attrName,
 			string attrValue)
 		{
-			SVGResult base_LoadSVGElementFromXMLNode;
+			SVGResult result;
 			try
 			{
 				if (attrName != null)
@@ -601,15 +601,15 @@ namespace SVGDOM
                         return SVGResult.OK;
                     }
                 }
-				base_LoadSVGElementFromXMLNode = base.LoadSVGElementFromXMLNode
+				result = base.LoadSVGElementFromXMLNode
 					(attrName, attrValue);
 			}
 			catch (Exception exception)
 			{
 				this.LastException = exception;
-				base_LoadSVGElementFromXMLNode = SVGResult.Exception;
+				result = SVGResult.Exception;
 			}
-			return base_LoadSVGElementFromXMLNode;
+			return result;
 		}
 
 		internal override bool LoadValueOnNodeChange(string attributeName,
