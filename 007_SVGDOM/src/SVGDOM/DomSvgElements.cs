@@ -188,8 +188,8 @@ namespace SVGDOM
 		{
 			GraphicsState gState;
 			RectangleF viewBox;
-			float sy;
-			float sx;
+			float widthScale;
+			float heightScale;
 			if (base.Display != objectVisibilityType.VISIBILITY_HIDDEN && 
 				base.Visibility != objectVisibilityType.VISIBILITY_HIDDEN)
 			{
@@ -213,16 +213,16 @@ namespace SVGDOM
 					{
 						// The scale is uniform: the clip box's longer side sets it, so content
 						// fits that side and may overflow the other. Example: clip 200x100 with
-						// viewBox 50x50 uses sy = 100/50 = 2, scaling both axes by 2.
-						sx = g.ClipBounds.Height / viewBox.Height;
-						sy = g.ClipBounds.Width / viewBox.Width;
+						// viewBox 50x50 uses widthScale = 200/50 = 4, scaling both axes by 4.
+						heightScale = g.ClipBounds.Height / viewBox.Height;
+						widthScale = g.ClipBounds.Width / viewBox.Width;
 						if (g.ClipBounds.Height > g.ClipBounds.Width)
 						{
-							g.ScaleTransform(sx, sx);
+							g.ScaleTransform(heightScale, heightScale);
 						}
 						else
 						{
-							g.ScaleTransform(sy, sy);
+							g.ScaleTransform(widthScale, widthScale);
 						}
 					}
 				}
