@@ -464,7 +464,7 @@ namespace SVGDOM
 
 		public long getCharNumAtPosition(ISvgPoint point)
 		{
-			return (long)0;
+			return 0;
 		}
 
 		public GraphicsPath GetCharPath(ulong charnum)
@@ -480,7 +480,7 @@ namespace SVGDOM
 
 		public float getComputedTextLength()
 		{
-			return (float)0;
+			return 0f;
 		}
 
 		public ISvgPoint getEndPositionOfChar(ulong charnum)
@@ -506,12 +506,12 @@ namespace SVGDOM
 
 		public long getNumberOfChars()
 		{
-			return (long)0;
+			return 0;
 		}
 
 		public float getRotationOfChar(ulong charnum)
 		{
-			return (float)0;
+			return 0f;
 		}
 
 		public ISvgPoint getStartPositionOfChar(ulong charnum)
@@ -530,7 +530,7 @@ namespace SVGDOM
 
 		public float getSubStringLength(ulong charnum, ulong nchars)
 		{
-			return (float)0;
+			return 0f;
 		}
 
 		public void Initialize()
@@ -624,40 +624,40 @@ namespace SVGDOM
 					// earlier glyph geometry is thrown away.
 					this._graphicsPath = new GraphicsPath();
 					this._graphicsPath.FillMode = FillMode.Winding;
-					this._internalCharacterPosition = (ulong)0;
+					this._internalCharacterPosition = 0;
 					this.LoadPositions(attributeValue, this._x.animVal,
 						SVGOrientation.SVG_ORIENTATION_X);
 					CSVGTextPositioningElement._currentCharacterPosition = 0L;
-					if (this.x.animVal.numberOfItems > (ulong)0)
+					if (this.x.animVal.numberOfItems > 0)
 					{
 						// The current point is static and shared by all text elements; it is set
 						// from the first x and y items when present.
 						CSVGTextPositioningElement._currentPoint.X = this.x.animVal.
-							getItem((ulong)0).value;
+							getItem(0).value;
 					}
-					if (this.y.animVal.numberOfItems > (ulong)0)
+					if (this.y.animVal.numberOfItems > 0)
 					{
 						CSVGTextPositioningElement._currentPoint.Y = this.y.animVal.
-							getItem((ulong)0).value;
+							getItem(0).value;
 					}
 				}
 				else if (attributeName == "y")
 				{
 					this._graphicsPath = new GraphicsPath();
 					this._graphicsPath.FillMode = FillMode.Winding;
-					this._internalCharacterPosition = (ulong)0;
+					this._internalCharacterPosition = 0;
 					this.LoadPositions(attributeValue, this._y.animVal, 
 						SVGOrientation.SVG_ORIENTATION_Y);
-					CSVGTextPositioningElement._currentCharacterPosition = (ulong)0;
-					if (this.x.animVal.numberOfItems > (ulong)0)
+					CSVGTextPositioningElement._currentCharacterPosition = 0;
+					if (this.x.animVal.numberOfItems > 0)
 					{
 						 CSVGTextPositioningElement._currentPoint.X = this.x.animVal.
-                             getItem((ulong)0).value;
+                             getItem(0).value;
 					}
-					if (this.y.animVal.numberOfItems > (ulong)0)
+					if (this.y.animVal.numberOfItems > 0)
 					{
 						CSVGTextPositioningElement._currentPoint.Y = this.y.animVal.
-							getItem((ulong)0).value;
+							getItem(0).value;
 					}
 				}
 			}
@@ -720,9 +720,9 @@ namespace SVGDOM
 				}
 				this._bIsSimpleElement = false;
 			}
-			if (this._x.animVal.numberOfItems > (ulong)1 || this._y.animVal.numberOfItems 
-                 > (ulong)1 || this._dx.animVal.numberOfItems > (ulong)1 || 
-                 this._dy.animVal.numberOfItems > (ulong)1 || base.GlyphOrientationVertical 
+			if (this._x.animVal.numberOfItems > 1 || this._y.animVal.numberOfItems 
+                 > 1 || this._dx.animVal.numberOfItems > 1 || 
+                 this._dy.animVal.numberOfItems > 1 || base.GlyphOrientationVertical 
                  != null)
 			{
 				this._bIsSimpleElement = false;
