@@ -39,20 +39,14 @@ namespace SVGDOM
             }
             else if (valueAsString.EndsWith("media"))
                 return -1;
-            else if (valueAsString.EndsWith("min"))
-                return Convert.ToSingle(valueAsString.Replace("min", ""), CultureInfo.InvariantCulture) * 60;
-            else if (valueAsString.EndsWith("h"))
-                return Convert.ToSingle(valueAsString.Replace("h", ""), CultureInfo.InvariantCulture) * 3600;
-            else if (valueAsString.Contains(":"))
-            {
-                // Full or partial clock value, hours:minutes:seconds or minutes:seconds.
-                float seconds = 0;
-                foreach (string part in valueAsString.Split(':'))
-                    seconds = seconds * 60 + Convert.ToSingle(part, CultureInfo.InvariantCulture);
-                return seconds;
-            }
             else
-                return Convert.ToSingle(valueAsString, CultureInfo.InvariantCulture);
+            {
+                // CSVGClockValue reads the rest: plain seconds, the "min" and "h" metrics, and full
+                // or partial clock values.
+                CSVGClockValue clockValue = new CSVGClockValue();
+                clockValue.valueAsString = valueAsString;
+                return clockValue.value;
+            }
         }
 
         /// <summary>
