@@ -562,8 +562,6 @@ namespace SVGDOM {
 						File.Delete(uri);
 						throw;
 					}
-					responseStream.Close();
-					webResponse.Close();
 					}
 				}
 				return uri;
