@@ -288,12 +288,14 @@ Partial Public Class EditorForm
     ''' toggling one effect off removes it.
     ''' </summary>
     Friend Sub Run()
+        Dim previous As RasterImage = CurrentImage
         CurrentImage = SourceImage.Clone()
         Run(CurrentImage, ImageAttributes)
         Me.rivMain.Image = CurrentImage
+        If previous IsNot Nothing AndAlso previous IsNot SourceImage AndAlso previous IsNot CurrentImage Then previous.Dispose()
         Me.RefreshControls()
-        ' The form and the viewer no longer hold the previous clone after the two reassignments
-        ' above. The forced collection reclaims it before the next edit.
+        ' The previous clone is disposed once the viewer shows the new one. The forced collection
+        ' reclaims what is left before the next edit.
         System.GC.Collect()
     End Sub
 
@@ -849,8 +851,10 @@ Partial Public Class EditorForm
     Private Sub btnUndoChanges_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUndoChanges.Click
         Dim message As String = SoltaVia.Resources.ResourcesFactory.StringResourceManager.GetString("QueryRestoreImageEffects")
         If MessageBox.Show(message, CompanyInfo.ProductName, MessageBoxButtons.OKCancel) = DialogResult.OK Then
+            Dim previous As RasterImage = Me.CurrentImage
             Me.CurrentImage = Me.SourceImage.Clone
             Me.rivMain.Image = Me.CurrentImage
+            If previous IsNot Nothing AndAlso previous IsNot Me.SourceImage Then previous.Dispose()
 
 
             Me.ImageAttributes.ResetEffects()
