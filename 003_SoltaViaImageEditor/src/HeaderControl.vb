@@ -44,6 +44,10 @@ Public Class HeaderControl
     RightImage = Nothing
   End Sub
 
+  Private Sub ResetRightImage()
+    ResetLRightImage()
+  End Sub
+
   <Browsable(True)> _
   Public Overrides Property BackgroundImage() As System.Drawing.Image
     Get
@@ -105,11 +109,11 @@ Public Class HeaderControl
       height = Math.Max(height, RightImage.Height)
     End If
     ' Clears the minimum size so the image height applies exactly. With no side image, height is 0
-    ' and MinimumSize still holds the control at its minimum.
+    ' and the current height is kept.
     If height > 0 Then
       MinimumSize = Size.Empty
+      Me.Height = height
     End If
-    Me.Height = height
   End Sub
 
 #End Region
