@@ -391,7 +391,7 @@ Public Property ImageIndex() As Integer
             End If
             If (ImageHoverIndex <> Value) Then
                 If (Value <> -1) Then
-                    _image = Nothing
+                    _imageHover = Nothing
                 End If
                 ImageHoverIndexer.Index = Value
                 Invalidate()
@@ -413,7 +413,7 @@ Public Property ImageHoverKey() As String
         End Get
         Set(ByVal Value As String)
             If (ImageHoverKey <> Value) Then
-                _image = Nothing
+                _imageHover = Nothing
                 ImageHoverIndexer.Key = Value
                 Invalidate()
             End If
@@ -441,7 +441,7 @@ Public Property ImageHoverKey() As String
             Return _imageHover
         End Get
         Set(ByVal Value As Image)
-            If Not (Image Is Value) Then
+            If Not (ImageHover Is Value) Then
                 _imageHover = Value
                 If (Value IsNot Nothing) Then
                     ImageHoverIndex = -1
@@ -495,7 +495,7 @@ Public Property ImageHoverKey() As String
         Set(ByVal Value As Integer)
             If (ImagePressedIndex <> Value) Then
                 If (value <> -1) Then
-                    _image = Nothing
+                    _imagePressed = Nothing
                 End If
                 ImagePressedIndexer.Index = Value
                 Invalidate()
@@ -516,7 +516,7 @@ Public Property ImageHoverKey() As String
         End Get
         Set(ByVal Value As String)
             If ImagePressedKey <> Value Then
-                _image = Nothing
+                _imagePressed = Nothing
                 ImagePressedIndexer.Key = Value
                 Invalidate()
             End If
@@ -544,7 +544,7 @@ Public Property ImageHoverKey() As String
             Return _imagePressed
         End Get
         Set(ByVal Value As Image)
-            If Not (Image Is Value) Then
+            If Not (ImagePressed Is Value) Then
                 _imagePressed = Value
                 If (value IsNot Nothing) Then
                     ImagePressedIndex = -1
@@ -630,7 +630,10 @@ Public Property ImageHoverKey() As String
         ' Chooses GDI+ (DrawString with a StringFormat) instead of GDI (TextRenderer with
         ' TextFormatFlags).
         If UseCompatibleTextRendering Then
-            Renderer.DrawText(e.Graphics, Me, Text, InternalLayout.TextRectangle, ForeColor, Font, InternalLayout.StringFormat)
+            Dim textRect As Rectangle = InternalLayout.TextRectangle
+            Using sf As StringFormat = InternalLayout.StringFormat
+                Renderer.DrawText(e.Graphics, Me, Text, textRect, ForeColor, Font, sf)
+            End Using
 
         Else
             Renderer.DrawText(e.Graphics, Me, Text, InternalLayout.TextRectangle, ForeColor, Font, InternalLayout.TextFormat)
@@ -641,7 +644,7 @@ Public Property ImageHoverKey() As String
 
         ' Paint the focus rectangle manually if the button is focused.
         If (Focused AndAlso ShowFocusCues) Then
-            ControlPaint.DrawFocusRectangle(e.Graphics, e.ClipRectangle)
+            ControlPaint.DrawFocusRectangle(e.Graphics, ClientRectangle)
 
         End If
         MyBase.OnPaint(e)
@@ -1157,6 +1160,11 @@ End Function
     End Sub
 
     Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        If (e.Button = MouseButtons.Left) Then
+            SetFlag(2, False)
+            SetFlag(4, False)
+            Invalidate()
+        End If
         MyBase.OnMouseUp(e)
     End Sub
 
@@ -1351,8 +1359,8 @@ End Function
             End If
 
             Dim direction As ToolStripTextDirection = ToolStripTextDirection.Horizontal
-            ' A disabled button uses DisabledColor unless that is empty, in which case the colour
-            ' is derived from BackColor.
+            ' A disabled button derives its colour from DisabledColor unless that is empty, in which
+            ' case the colour is derived from BackColor.
             If Not Button.Enabled Then
                 If button.DisabledColor.IsEmpty Then
 
@@ -1362,7 +1370,7 @@ End Function
                     textColor = ControlPaintHelper.DisabledTextColor(Button.BackColor)
 
                 Else
-                    textColor = Button.DisabledColor
+                    textColor = ControlPaintHelper.DisabledTextColor(Button.DisabledColor)
                 End If
             End If
             If direction <> ToolStripTextDirection.Horizontal AndAlso textRectangle.Width > 0 AndAlso textRectangle.Height > 0 Then
