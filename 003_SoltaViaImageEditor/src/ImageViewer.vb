@@ -29,6 +29,7 @@ Partial Public Class ImageViewer
     Private m_ControlPoint As Leadtools.Annotations.AnnRectangleControlPoint
     Private m_OriginControlPoint As Leadtools.Annotations.AnnEllipseControlPoint
     Private m_Designer As Leadtools.Annotations.AnnDesigner
+    Private m_HookedImage As Leadtools.RasterImage
 #End Region
 
     Public Sub New()
@@ -139,6 +140,7 @@ Partial Public Class ImageViewer
                 g.FillRectangle(brush, rightRect)
                 g.FillRectangle(brush, topRect)
                 g.FillRectangle(brush, bottomRect)
+                brush.Dispose()
             End If
 
             borderPen = New Pen(Color.Gray)
@@ -155,6 +157,7 @@ Partial Public Class ImageViewer
             g.FillRectangle(brush, Me.GetHandleRectangle(HandleType.SizeRightTop))
             g.FillRectangle(brush, Me.GetHandleRectangle(HandleType.SizeRightBottom))
             g.FillRectangle(brush, Me.GetHandleRectangle(HandleType.SizeLeftBottom))
+            brush.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -707,6 +710,10 @@ Partial Public Class ImageViewer
 
         ' Changes made to the image in place also refresh the bounds and the frame, through
         ' Image_Changed.
+        If m_HookedImage IsNot Nothing Then
+            RemoveHandler m_HookedImage.Changed, AddressOf Image_Changed
+        End If
+        m_HookedImage = Image
         If Image IsNot Nothing Then
             AddHandler Image.Changed, AddressOf Image_Changed
         End If
@@ -880,6 +887,7 @@ Partial Public Class ImageViewer
         m_Container.Transform = Me.Transform.Clone()
         Dim g As Graphics = Me.CreateGraphics()
         m_Container.UnitConverter = New Leadtools.Annotations.AnnUnitConverter(g.DpiX, g.DpiY)
+        g.Dispose()
     End Sub
 
     ''' <summary>
