@@ -291,6 +291,51 @@ Public Class EditorFormTests
     End Sub
 
     <Fact>
+    Public Sub ImageButtonShowsEachStatesImageAndReadableDisabledText()
+        Dim normal As New Bitmap(8, 8), pressed As New Bitmap(8, 8)
+        Using list As New ImageList(), button As New ImageButton() With {.Size = New Size(80, 24), .BackColor = Color.White}
+            list.Images.Add(New Bitmap(8, 8))
+            button.ImageList = list
+            button.Image = normal
+            ' A hover image from the list leaves the directly set normal image alone.
+            button.ImageHoverIndex = 0
+            Assert.Same(normal, button.Image)
+
+            ' The pressed image shows while the left button is held, and not after the click.
+            button.ImagePressed = pressed
+            Invoke(button, GetType(Control), "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+            Assert.Same(pressed, Invoke(button, GetType(ImageButton), "GetImage"))
+            Invoke(button, GetType(Control), "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+            Assert.Same(normal, Invoke(button, GetType(ImageButton), "GetImage"))
+
+            ' Disabled text is painted in a colour other than the background.
+            button.Image = Nothing
+            button.ImageList = Nothing
+            button.Enabled = False
+            Dim painted As New List(Of Integer)
+            For Each text As String In {"", "Rotate"}
+                button.Text = text
+                Using bmp As New Bitmap(80, 24)
+                    button.DrawToBitmap(bmp, New Rectangle(0, 0, 80, 24))
+                    painted.Add(Enumerable.Range(0, 80 * 24).Count(Function(i) bmp.GetPixel(i Mod 80, i \ 80).ToArgb() <> Color.White.ToArgb()))
+                End Using
+            Next
+            Assert.True(painted(1) > painted(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HeaderKeepsItsHeightWhenItsSideImagesAreRemoved()
+        Using header As New HeaderControl()
+            header.LeftImage = New Bitmap(1, 40)
+            Assert.Equal(40, header.Height)
+            header.LeftImage = Nothing
+            header.RightImage = Nothing
+            Assert.Equal(40, header.Height)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ImageAttributesCompareByValueAndCloneDeeply()
         Dim a As ImageAttributes = SquareFrame()
         a.HueAttributes.Angle = 30
