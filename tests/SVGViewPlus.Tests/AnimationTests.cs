@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Reflection;
 using System.Threading;
 using SVGDOM;
 using Xunit;
@@ -64,16 +65,28 @@ public class AnimationTests
         }
     }
 
+    // Reads on the UI thread under the paint lock, which the animation thread holds while it writes animated values.
+    static T Read<T>(LiveView live, Func<T> read)
+    {
+        Mutex paint = (Mutex)typeof(SVGVIEW.SVGViewControl).GetField("mutexPaint", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(live.View);
+        return live.Run(() =>
+        {
+            paint.WaitOne();
+            try { return read(); }
+            finally { paint.ReleaseMutex(); }
+        });
+    }
+
     // The animated x of a rect.
     static float X(LiveView live, string id)
     {
-        return live.Run(() => ((ISvgRectElement)live.View.SVGDocument.getElementById(id)).x.animVal.value);
+        return Read(live, () => ((ISvgRectElement)live.View.SVGDocument.getElementById(id)).x.animVal.value);
     }
 
     // The x of the first transform of a shape, the translate an animation puts there.
     static float TranslateX(LiveView live, string id)
     {
-        return live.Run(() =>
+        return Read(live, () =>
         {
             ISvgTransformList list = ((ISvgTransformable)live.View.SVGDocument.getElementById(id)).transform.animVal;
             return list.numberOfItems > 0 ? list.getItem(0).matrix.e : 0;
@@ -83,7 +96,7 @@ public class AnimationTests
     // The x of the animated first move of a path.
     static float MoveX(LiveView live, string id)
     {
-        return live.Run(() =>
+        return Read(live, () =>
         {
             ISvgPathSegList list = ((ISvgPathElement)live.View.SVGDocument.getElementById(id)).animatedPathSegList;
             return list.numberOfItems > 0 ? ((ISvgPathSegMovetoAbs)list.getItem(0)).x : 0;
