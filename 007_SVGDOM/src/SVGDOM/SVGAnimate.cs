@@ -40,10 +40,10 @@ namespace SVGDOM
 				}
 				case "to":
 				{
-					Color color2 = MiscGraphics.ColorFromString(attributeValue, 1f);
-					this._toValueR = color2.R;
-					this._toValueG = color2.G;
-					this._toValueB = color2.B;
+					Color color = MiscGraphics.ColorFromString(attributeValue, 1f);
+					this._toValueR = color.R;
+					this._toValueG = color.G;
+					this._toValueB = color.B;
 					break;
 				}
 				default:
