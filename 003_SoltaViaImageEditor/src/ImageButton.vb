@@ -35,8 +35,7 @@ Public Class ImageButton
 
     Protected Overrides ReadOnly Property DefaultSize() As Size
         Get
-            Dim size As New Size(75, 23)
-            Return size
+            Return New Size(75, 23)
         End Get
     End Property
 
