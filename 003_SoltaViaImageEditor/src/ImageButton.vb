@@ -575,7 +575,6 @@ Public Property ImageHoverKey() As String
     End Function
 
     Private Sub SetFlag(ByVal flag As Integer, ByVal value As Boolean)
-        Dim oldValue As Boolean = (_state And flag) <> 0
         If value Then
             _state = (_state Or flag)
         Else
