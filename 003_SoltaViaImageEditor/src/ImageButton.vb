@@ -1543,26 +1543,26 @@ End Function
         ''' has no check mark, so the check takes no room.
         ''' </summary>
         Friend Function CommonLayoutOptions() As ImageButtonLayoutOptions
-            Dim layout As New ImageButtonLayoutOptions(_owner)
-            layout.client = LayoutUtils.DeflateRect(_owner.ClientRectangle, _owner.Padding)
-            layout.padding = _owner.Padding
-            layout.borderSize = 1
-            layout.paddingSize = 1
-            layout.growBorderBy1PxWhenDefault = True
-            layout.isDefault = _owner.IsDefault
-            layout.maxFocus = True
-            layout.font = _owner.Font
-            layout.text = _owner.Text
-            layout.imageSize = If(_owner.Image Is Nothing, Size.Empty, _owner.Image.Size)
-            layout.imageAlign = _owner.ImageAlign
-            layout.textAlign = _owner.TextAlign
-            layout.textImageRelation = _owner.TextImageRelation
-            layout.layoutRTL = _owner.RightToLeft = RightToLeft.Yes
-            layout.useCompatibleTextRendering = _owner.UseCompatibleTextRendering
-            layout.shadowedText = Not _owner.Enabled
-            layout.StringFormat = _owner.CreateStringFormat()
-            layout.gdiTextFormatFlags = _owner.CreateTextFormatFlags()
-            Return layout
+            Dim options As New ImageButtonLayoutOptions(_owner)
+            options.client = LayoutUtils.DeflateRect(_owner.ClientRectangle, _owner.Padding)
+            options.padding = _owner.Padding
+            options.borderSize = 1
+            options.paddingSize = 1
+            options.growBorderBy1PxWhenDefault = True
+            options.isDefault = _owner.IsDefault
+            options.maxFocus = True
+            options.font = _owner.Font
+            options.text = _owner.Text
+            options.imageSize = If(_owner.Image Is Nothing, Size.Empty, _owner.Image.Size)
+            options.imageAlign = _owner.ImageAlign
+            options.textAlign = _owner.TextAlign
+            options.textImageRelation = _owner.TextImageRelation
+            options.layoutRTL = _owner.RightToLeft = RightToLeft.Yes
+            options.useCompatibleTextRendering = _owner.UseCompatibleTextRendering
+            options.shadowedText = Not _owner.Enabled
+            options.StringFormat = _owner.CreateStringFormat()
+            options.gdiTextFormatFlags = _owner.CreateTextFormatFlags()
+            Return options
         End Function
 
         Private Function GetLayoutData() As LayoutData
