@@ -1908,12 +1908,12 @@ End Function
             Else
                 ' The focus box around the text is one pixel larger on the left, top and right and
                 ' two pixels larger below, e.g. text 10,5,40,15 gives 9,4,42,18.
-                Dim dismissButtonPadding As Rectangle = New Rectangle(layout.textBounds.X - 1, layout.textBounds.Y - 1, layout.textBounds.Width + 2, layout.textBounds.Height + 3)
+                Dim textFocus As Rectangle = New Rectangle(layout.textBounds.X - 1, layout.textBounds.Y - 1, layout.textBounds.Width + 2, layout.textBounds.Height + 3)
                 If imageSize <> Size.Empty Then
                     ' focus is the both w/the added padding
-                    layout.focus = Rectangle.Union(dismissButtonPadding, layout.imageBounds)
+                    layout.focus = Rectangle.Union(textFocus, layout.imageBounds)
                 Else
-                    layout.focus = dismissButtonPadding
+                    layout.focus = textFocus
                 End If
             End If
 
