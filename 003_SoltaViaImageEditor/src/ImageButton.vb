@@ -2177,21 +2177,21 @@ End Function
                 End If
             End If
 
-            Dim bottom2 As Integer
+            Dim textBottom As Integer
 
             ' GDI text is kept inside the padded area. GDI+ text is kept only inside the field,
             ' which is larger by textImageInset on each side.
             If Not useCompatibleTextRendering Then
-                bottom2 = Math.Min(layout.textBounds.Bottom, paddedClientRectangle.Bottom)
+                textBottom = Math.Min(layout.textBounds.Bottom, paddedClientRectangle.Bottom)
                 layout.textBounds.Y = Math.Max(layout.textBounds.Y, paddedClientRectangle.Y)
             Else
-                bottom2 = Math.Min(layout.textBounds.Bottom, layout.field.Bottom)
+                textBottom = Math.Min(layout.textBounds.Bottom, layout.field.Bottom)
                 layout.textBounds.Y = Math.Max(layout.textBounds.Y, layout.field.Y)
             End If
 
             ' The height is recomputed from the clamped top and bottom, so text starting above the
             ' limit loses height rather than moving down as a whole.
-            layout.textBounds.Height = bottom2 - layout.textBounds.Y
+            layout.textBounds.Height = textBottom - layout.textBounds.Y
         End Sub
 
         ''' <summary>
