@@ -2325,12 +2325,11 @@ End Function
                 format.Alignment = gdipAlignment
                 format.LineAlignment = gdipLineAlignment
 
-                Dim retval As StringFormat = format
                 If disableWordWrapping Then
-                    retval.FormatFlags = retval.FormatFlags Or StringFormatFlags.NoWrap
+                    format.FormatFlags = format.FormatFlags Or StringFormatFlags.NoWrap
 
                 End If
-                Return retval
+                Return format
 
             End Get
             Set(ByVal value As StringFormat)
