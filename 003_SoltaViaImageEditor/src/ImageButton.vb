@@ -2418,11 +2418,11 @@ End Function
             ' for the bottom row, and 1 is subtracted. TopLeft gives 0, TopRight 2, MiddleCenter 5
             ' and BottomRight 10; indices 3 and 7 never occur. Only a single member lands inside
             ' the 11-entry table, and 0 gives -1.
-            Dim horizontal As Integer = xContentAlignmentToIndex(CInt(alignment) And &HF)
-            Dim vertical As Integer = xContentAlignmentToIndex((CInt(alignment) >> 4) And &HF)
-            Dim rtlAdjusted As Integer = xContentAlignmentToIndex((CInt(alignment) >> 8) And &HF)
+            Dim topRow As Integer = xContentAlignmentToIndex(CInt(alignment) And &HF)
+            Dim middleRow As Integer = xContentAlignmentToIndex((CInt(alignment) >> 4) And &HF)
+            Dim bottomRow As Integer = xContentAlignmentToIndex((CInt(alignment) >> 8) And &HF)
 
-            Dim index As Integer = (If(vertical <> 0, 4, 0)) Or (If(rtlAdjusted <> 0, 8, 0)) Or horizontal Or vertical Or rtlAdjusted
+            Dim index As Integer = (If(middleRow <> 0, 4, 0)) Or (If(bottomRow <> 0, 8, 0)) Or topRow Or middleRow Or bottomRow
             index -= 1
             Return index
         End Function
