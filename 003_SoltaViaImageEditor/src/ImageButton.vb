@@ -3058,9 +3058,9 @@ End Function
 
             Public Sub New(ByVal color As Color)
                 _isSystemColors_Control = (color.ToKnownColor() = SystemColors.Control.ToKnownColor())
-                Dim r As Integer = CInt(Fix(color.R))
-                Dim [g] As Integer = CInt(Fix(color.G))
-                Dim b As Integer = CInt(Fix(color.B))
+                Dim r As Integer = color.R
+                Dim [g] As Integer = color.G
+                Dim b As Integer = color.B
                 Dim cmax As Integer = Math.Max(Math.Max(r, [g]), b)
                 Dim cmin As Integer = Math.Min(Math.Min(r, [g]), b)
                 Dim sum As Integer = cmax + cmin
@@ -3127,9 +3127,9 @@ End Function
                             Dim ctlDarkDark As Color = SystemColors.ControlDarkDark
                             ' we can't call Darker on these values, it would just give us back the same color.
                             ' We want to darken the systemcolor - so that we can handle all colors correctly.
-                            Dim redDelta As Byte = CByte(Fix(ctlDark.R - ctlDarkDark.R))
-                            Dim greenDelta As Byte = CByte(Fix(ctlDark.G - ctlDarkDark.G))
-                            Dim blueDelta As Byte = CByte(Fix(ctlDark.B - ctlDarkDark.B))
+                            Dim redDelta As Byte = ctlDark.R - ctlDarkDark.R
+                            Dim greenDelta As Byte = ctlDark.G - ctlDarkDark.G
+                            Dim blueDelta As Byte = ctlDark.B - ctlDarkDark.B
                             Return Color.FromArgb(ctlDark.R - CByte(redDelta * percDarker), ctlDark.G - CByte(greenDelta * percDarker), ctlDark.B - CByte(blueDelta * percDarker))
                     End Select
                 End If
@@ -3159,7 +3159,7 @@ End Function
             End Operator
 
             Public Overrides Function GetHashCode() As Integer
-                Return CInt((_hue << 6) Or (_saturation << 2) Or Luminosity)
+                Return (_hue << 6) Or (_saturation << 2) Or Luminosity
             End Function
 
             Public Function Lighter(ByVal percLighter As Single) As Color
@@ -3175,9 +3175,9 @@ End Function
                             Dim ctlLightLight As Color = SystemColors.ControlLightLight
 
 
-                            Dim redDelta As Byte = CByte(Fix(ctlLight.R - ctlLightLight.R))
-                            Dim greenDelta As Byte = CByte(Fix(ctlLight.G - ctlLightLight.G))
-                            Dim blueDelta As Byte = CByte(Fix(ctlLight.B - ctlLightLight.B))
+                            Dim redDelta As Byte = ctlLight.R - ctlLightLight.R
+                            Dim greenDelta As Byte = ctlLight.G - ctlLightLight.G
+                            Dim blueDelta As Byte = ctlLight.B - ctlLightLight.B
                             Return Color.FromArgb(ctlLight.R - CByte(redDelta * percLighter), ctlLight.G - CByte(greenDelta * percLighter), ctlLight.B - CByte(blueDelta * percLighter))
                     End Select
                 End If
@@ -3243,7 +3243,7 @@ End Function
                     b = CByte(((HueToRGB(magic1, magic2, hue - (HLSMax \ 3)) * RGBMax) + (HLSMax \ 2)) / HLSMax)
 
                 End If
-                Return Color.FromArgb(CInt(r), CInt([g]), CInt(b))
+                Return Color.FromArgb(r, [g], b)
             End Function
 
             Private Function HueToRGB(ByVal n1 As Integer, ByVal n2 As Integer, ByVal hue As Integer) As Integer
