@@ -513,22 +513,22 @@ Partial Public Class ImageViewer
     ''' bottom edges. Width and height are kept at 1 or more.
     ''' </summary>
     Private Function ValidateRegion(ByVal r As Rectangle) As Rectangle
-        Dim incX As Integer
+        Dim shift As Integer
         If r.X < m_ImageBounds.X Then
-            incX = m_ImageBounds.X - r.X
-            r.X += incX
+            shift = m_ImageBounds.X - r.X
+            r.X += shift
         End If
         If r.Y < m_ImageBounds.Y Then
-            incX = m_ImageBounds.Y - r.Y
-            r.Y += incX
+            shift = m_ImageBounds.Y - r.Y
+            r.Y += shift
         End If
         If r.Right > m_ImageBounds.Right Then
-            incX = m_ImageBounds.Right - r.Right
-            r.X += incX
+            shift = m_ImageBounds.Right - r.Right
+            r.X += shift
         End If
         If r.Bottom > m_ImageBounds.Bottom Then
-            incX = m_ImageBounds.Bottom - r.Bottom
-            r.Y += incX
+            shift = m_ImageBounds.Bottom - r.Bottom
+            r.Y += shift
         End If
 
         If r.Width < 1 Then
@@ -547,22 +547,22 @@ Partial Public Class ImageViewer
     End Function
 
     Private Function ValidateRegion(ByVal r As Rectangle, ByVal handle As HandleType) As Rectangle
-        Dim incX As Integer
+        Dim shift As Integer
         If r.X < m_ImageBounds.X Then
-            incX = m_ImageBounds.X - r.X
-            r.X += incX
+            shift = m_ImageBounds.X - r.X
+            r.X += shift
         End If
         If r.Y < m_ImageBounds.Y Then
-            incX = m_ImageBounds.Y - r.Y
-            r.Y += incX
+            shift = m_ImageBounds.Y - r.Y
+            r.Y += shift
         End If
         If r.Right > m_ImageBounds.Right Then
-            incX = m_ImageBounds.Right - r.Right
-            r.X += incX
+            shift = m_ImageBounds.Right - r.Right
+            r.X += shift
         End If
         If r.Bottom > m_ImageBounds.Bottom Then
-            incX = m_ImageBounds.Bottom - r.Bottom
-            r.Y += incX
+            shift = m_ImageBounds.Bottom - r.Bottom
+            r.Y += shift
         End If
         Dim pImage As Single = Me.Image.Width / Me.m_ImageBounds.Width
         Dim imgWidth As Integer = CInt(r.Width * pImage)
