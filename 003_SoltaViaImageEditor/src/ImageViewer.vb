@@ -277,17 +277,17 @@ Partial Public Class ImageViewer
                             ' DefaultClipRegion. Only one side is ever reduced, so the frame stays
                             ' inside the bounds clamped above.
                             If EnforceRelation Then
-                                Dim iRatio1 As Single = DefaultClipRegion.Width / DefaultClipRegion.Height
-                                Dim iRatio2 As Single = r.Width / r.Height
-                                If iRatio1 <> iRatio2 Then
+                                Dim targetRatio As Single = DefaultClipRegion.Width / DefaultClipRegion.Height
+                                Dim frameRatio As Single = r.Width / r.Height
+                                If targetRatio <> frameRatio Then
                                     ' The target is wider than the frame, so the width is kept and
                                     ' the height lowered. Example: a 400 x 300 default and a 200 x
                                     ' 200 frame give h = 150. For top handles the top edge moves
                                     ' down by the difference, keeping the bottom edge in place.
                                     ' The X shift is zero here because w equals the width.
-                                    If iRatio1 > iRatio2 Then
+                                    If targetRatio > frameRatio Then
                                         Dim w As Integer = r.Width
-                                        Dim h As Integer = CInt(r.Width / iRatio1)
+                                        Dim h As Integer = CInt(r.Width / targetRatio)
                                         Select Case m_CaptureHandle
                                             Case HandleType.SizeLeftTop
                                                 r.X += r.Width - w
@@ -312,7 +312,7 @@ Partial Public Class ImageViewer
                                         ' width reduced. Example: a 400 x 300 default and a 300 x
                                         ' 150 frame give w = 200. A left handle then moves X right
                                         ' by 100, so the right edge stays put.
-                                        Dim w As Integer = CInt(r.Height * iRatio1)
+                                        Dim w As Integer = CInt(r.Height * targetRatio)
                                         Dim h As Integer = r.Height
                                         Select Case m_CaptureHandle
                                             Case HandleType.SizeLeftTop
