@@ -481,20 +481,20 @@ Partial Public Class ImageViewer
         Dim recBounds As Rectangle
         If Not Me.Image Is Nothing Then
             Dim sizeI As Size = Me.Image.ImageSize
-            Dim iRatio As Single
-            iRatio = sizeI.Height / Me.Image.ImageSize.Width
-            Dim dRatio As Single
-            dRatio = Me.DisplayRectangle.Height / Me.DisplayRectangle.Width
+            Dim imageRatio As Single
+            imageRatio = sizeI.Height / Me.Image.ImageSize.Width
+            Dim displayRatio As Single
+            displayRatio = Me.DisplayRectangle.Height / Me.DisplayRectangle.Width
             Dim bF As New RectangleF
-            If dRatio < iRatio Then
+            If displayRatio < imageRatio Then
                 bF.Y = 0
                 bF.Height = Me.DisplayRectangle.Height
-                bF.Width = Me.DisplayRectangle.Height / iRatio
+                bF.Width = Me.DisplayRectangle.Height / imageRatio
                 bF.X = (Me.DisplayRectangle.Width - bF.Width) / 2
             Else
                 bF.X = 0
                 bF.Width = Me.DisplayRectangle.Width
-                bF.Height = Me.DisplayRectangle.Width * iRatio
+                bF.Height = Me.DisplayRectangle.Width * imageRatio
                 bF.Y = (Me.DisplayRectangle.Height - bF.Height) / 2
             End If
             recBounds.X = Fix(bF.X)
