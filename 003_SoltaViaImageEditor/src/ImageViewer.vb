@@ -406,8 +406,8 @@ Partial Public Class ImageViewer
 
     Private Sub ImageViewer_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
-        ' 46 is the Delete key value. Deletion applies only in red-eye mode.
-        If e.KeyValue = 46 AndAlso m_EditMode = EditModeType.RemoveRedEyes Then
+        ' Deletion applies only in red-eye mode.
+        If e.KeyValue = Keys.Delete AndAlso m_EditMode = EditModeType.RemoveRedEyes Then
             DeleteSelectedObject()
         End If
 
