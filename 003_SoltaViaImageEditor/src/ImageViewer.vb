@@ -740,7 +740,7 @@ Partial Public Class ImageViewer
     ''' Red-eye rectangles are painted after the image, so they appear over it, and only in red-eye
     ''' mode.
     ''' </summary>
-    Private Sub ImageViewer_PostTransformPaint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.PostImagePaint
+    Private Sub ImageViewer_PostImagePaint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.PostImagePaint
         If m_Container IsNot Nothing AndAlso EditMode = EditModeType.RemoveRedEyes Then
             m_Container.Draw(e.Graphics)
         End If
