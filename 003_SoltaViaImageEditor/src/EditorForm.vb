@@ -556,8 +556,6 @@ Partial Public Class EditorForm
     ''' (0, 50, 300, 300).
     ''' </summary>
     Private Function GetRegion(ByVal imageSize As Size, ByVal bounds As Rectangle) As Rectangle
-        Dim newRegion As Rectangle
-
         ' A zero height in either size makes the ratio infinite or not a number, and the CInt
         ' calls below then cannot produce a valid Integer.
         Dim imageRatio As Single = CSng(imageSize.Width / imageSize.Height)
@@ -577,9 +575,7 @@ Partial Public Class EditorForm
             newY = CInt((imageSize.Height - newHeight) / 2)
         End If
 
-        newRegion = New Rectangle(newX, newY, newWidth, newHeight)
-
-        Return newRegion
+        Return New Rectangle(newX, newY, newWidth, newHeight)
     End Function
 
 #End Region
