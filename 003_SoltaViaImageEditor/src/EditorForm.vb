@@ -53,7 +53,7 @@ Partial Public Class EditorForm
     Private m_RemoveRedEye As Boolean
     Private m_AllowRegionAdjustment As Boolean
     Private m_DefaultClipRegion As Rectangle
-    Private m_Image As RasterImage
+    Private m_SourceImage As RasterImage
     Private m_CurrentImage As RasterImage
 #End Region
 
@@ -92,10 +92,10 @@ Partial Public Class EditorForm
 
     Public Property SourceImage() As RasterImage
         Get
-            Return m_Image
+            Return m_SourceImage
         End Get
         Set(ByVal value As RasterImage)
-            m_Image = value
+            m_SourceImage = value
         End Set
     End Property
 
