@@ -137,11 +137,11 @@ Public Class LabelEx
     ''' height so there are no white spaces, but all contents are still visible.
     ''' </summary>
     Protected Overridable Sub SetAutoSizedHeight()
-        Dim newSize As Integer = CalculateTextHeight()
+        Dim newHeight As Integer = CalculateTextHeight()
         ' A MaximumHeight of 0 means no cap. For example, if the text needs 80 pixels, a cap
         ' of 50 gives a height of 50, and a cap of 0 gives 80.
-        If MaximumHeight >= newSize OrElse MaximumHeight = 0 Then
-            Me.Height = newSize
+        If MaximumHeight >= newHeight OrElse MaximumHeight = 0 Then
+            Me.Height = newHeight
         Else
             Me.Height = MaximumHeight
         End If
