@@ -292,7 +292,7 @@ Partial Public Class EditorForm
         CurrentImage = SourceImage.Clone()
         Run(CurrentImage, ImageAttributes)
         Me.rivMain.Image = CurrentImage
-        If previous IsNot Nothing AndAlso previous IsNot SourceImage AndAlso previous IsNot CurrentImage Then previous.Dispose()
+        If previous IsNot Nothing AndAlso previous IsNot SourceImage Then previous.Dispose()
         Me.RefreshControls()
         ' The previous clone is disposed once the viewer shows the new one. The forced collection
         ' reclaims what is left before the next edit.
