@@ -323,9 +323,7 @@ namespace SVGDOM {
                 PermissionSet Permission = new PermissionSet(PermissionState.None);
 
                 SecurityPermissionFlag flags = 0;
-                flags = flags | SecurityPermissionFlag.UnmanagedCode // call unmanaged code from DLL
-                    | SecurityPermissionFlag.SkipVerification // load unverifiable image
-                    | SecurityPermissionFlag.Execution // run managed code
+                flags = flags | SecurityPermissionFlag.Execution // run managed code
                     | SecurityPermissionFlag.ControlThread; // control threads
 
 
