@@ -9,7 +9,7 @@ using Xunit;
 [Collection("Viewer")]
 public class BindingTests
 {
-    const string Target = "<rect id='src' width='12' height='10'/><rect id='r' y='20' width='10' height='10'>" +
+    const string Target = "<pattern id='p' width='5' height='5'/><rect id='src' width='12' height='10'/><rect id='r' y='20' width='10' height='10'>" +
         "<set attributeName='width' to='{data}' begin='0s' dur='10s'/></rect>";
 
     static string WebRequest(string url, string parameters = "<w>{src.width}</w>")
@@ -30,6 +30,7 @@ public class BindingTests
     [Theory]
     [InlineData("<w>{src.width}</w>")]
     [InlineData("<w>{src.width}</w><h>{src.height}</h>")]
+    [InlineData("<w>{src.width}</w><x>{p.x}</x>")]
     public void SetTakesTheResultOfASoapCallThatCarriesAnotherElementsValue(string parameters)
     {
         string url = "http://127.0.0.1:" + FreePort() + "/service/";
@@ -65,7 +66,7 @@ public class BindingTests
             }
         }
         Assert.Equal("http://tempuri.org/GetWidth", action);
-        Assert.Contains(parameters.Replace("{src.width}", "12").Replace("{src.height}", "10"), request);
+        Assert.Contains(parameters.Replace("{src.width}", "12").Replace("{src.height}", "10").Replace("{p.x}", "0"), request);
     }
 
     [Fact]

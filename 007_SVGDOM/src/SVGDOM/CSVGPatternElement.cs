@@ -53,18 +53,18 @@ namespace SVGDOM
 				switch (propertyName) 
 				{
 					case "x": 
-						// Throws NullReferenceException if the attribute was never loaded, because
-						// _x is still null.
-						propertyValue = _x.animVal.value.ToString();  
+						// An attribute that was never loaded reads as its default, 0, as when the
+						// pattern is drawn.
+						propertyValue = _x == null ? "0" : _x.animVal.value.ToString();  
 						return true;
 					case "y":
-						propertyValue = _y.animVal.value.ToString();  
+						propertyValue = _y == null ? "0" : _y.animVal.value.ToString();  
 						return true;
 					case "width":
-						propertyValue = _width.animVal.value.ToString();  
+						propertyValue = _width == null ? "0" : _width.animVal.value.ToString();  
 						return true;
 					case "height":
-						propertyValue = _height.animVal.value.ToString();  
+						propertyValue = _height == null ? "0" : _height.animVal.value.ToString();  
 						return true;
 				}
 				return false;

@@ -534,12 +534,12 @@ namespace SVGDOM
 					pat2 = pat.OwnerDocument.GetElementById(href) as CSVGPatternElement;
 					if (pat2 == null)
 						return null;
-					if (pat2.x.animVal != null)
+					if (pat2.x != null)
 						ptx = (int)pat2.x.animVal.value;
-					if (pat2.y.animVal != null)
+					if (pat2.y != null)
 					    pty = (int)pat2.y.animVal.value;
 									
-					if (pat2.width.animVal != null)
+					if (pat2.width != null)
 					{
 						if (pat2.width.animVal.unitType != SVGLengthType.SVG_LENGTHTYPE_PERCENTAGE)
 						{
@@ -552,7 +552,7 @@ namespace SVGDOM
 						}
 					}
 									
-					if (pat2.height.animVal != null)
+					if (pat2.height != null)
 					{
 						if (pat2.height.animVal.unitType != SVGLengthType.SVG_LENGTHTYPE_PERCENTAGE)
 						{
