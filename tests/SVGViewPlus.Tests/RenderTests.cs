@@ -42,6 +42,7 @@ public class RenderTests
         "<rect width='100' height='50' fill='url(#p)'/>", 55, 25, 50, 75)]
     [InlineData("<defs><symbol id='s' viewBox='10 10 20 20'><rect x='10' y='10' width='20' height='20' fill='red'/></symbol></defs>" +
         "<use xmlns:xlink='http://www.w3.org/1999/xlink' xlink:href='#s' width='40' height='40'/>", 5, 5, 45, 45)]
+    [InlineData("<pageSet transform='translate(50,0)'/><rect width='40' height='40' fill='red'/>", 20, 20, 70, 20)]
     [InlineData("<defs><pattern id='a' width='10' height='10' patternUnits='userSpaceOnUse'><rect width='10' height='10' fill='red'/></pattern>" +
         "<pattern id='b' xmlns:xlink='http://www.w3.org/1999/xlink' xlink:href='#a'/></defs><rect width='100' height='50' fill='url(#b)'/>", 50, 25, 50, 75)]
     public void ShapeIsPaintedInsideAndNotOutside(string body, int inX, int inY, int outX, int outY)

@@ -84,12 +84,11 @@ namespace SVGDOM
             CSVGPageElement page = this.OwnerDocument.GetElementById(Ref.animVal) as CSVGPageElement;
             if (page != null)
             {
-                // The graphics state is restored only when a page was found. If no page matches,
-                // any state pushed by ApplyTransforms is left on the Graphics.
                 this.Draw(page, g);
-                if (gs != null)
-                    g.Restore(gs);
             }
+            // Restored whether or not a page matched, so later siblings keep their own transform.
+            if (gs != null)
+                g.Restore(gs);
         }
 
         internal override void Reset()
