@@ -25,6 +25,7 @@ sealed class LiveView : IDisposable
         public void Down(int x, int y) { OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, x, y, 0)); }
         public void Up(int x, int y) { OnMouseUp(new MouseEventArgs(MouseButtons.Left, 1, x, y, 0)); }
         public void Click() { OnClick(EventArgs.Empty); }
+        public void Wheel(int delta) { OnMouseWheel(new MouseEventArgs(MouseButtons.None, 0, 10, 10, delta)); }
     }
 
     public LiveView(string body, string svgAttributes = "width='200' height='200'")

@@ -133,7 +133,7 @@ public class ViewTests
         using (LiveView live = new LiveView("<rect"))
         {
             Assert.NotEmpty(live.Run(() => live.View.GetLastError()));
-            live.Run(() => { live.View.Move(10, 10); live.View.Down(10, 10); live.View.Move(90, 90); live.View.Up(90, 90); live.View.Click(); });
+            live.Run(() => { live.View.Move(10, 10); live.View.Down(10, 10); live.View.Move(90, 90); live.View.Up(90, 90); live.View.Click(); live.View.Wheel(120); });
             live.Run(() => { live.View.ZoomIn(0, 0, 10, 10); live.View.ZoomOut(); });
             Assert.Null(live.Run(() => live.View.NodeAt(new PointF(10, 10))));
             Assert.Equal(PointF.Empty, live.Run(() => live.View.ClientToSvg(new Point(10, 10))));

@@ -1096,7 +1096,7 @@ namespace SVGVIEW
          if (!this.DisableMouseWheel)
          {
             ISvgZoomAndPan zoom = this._SVGRootElement;
-            if (zoom == null || zoom.zoomAndPan != SVGZoomAndPanType.SVG_ZOOMANDPAN_DISABLE)
+            if (zoom != null && zoom.zoomAndPan != SVGZoomAndPanType.SVG_ZOOMANDPAN_DISABLE)
             {
                base.OnMouseWheel(e);
 
