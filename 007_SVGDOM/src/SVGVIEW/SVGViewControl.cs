@@ -1941,7 +1941,7 @@ namespace SVGVIEW
 					}
 					if (_SVGDocumentController != null)
 					{
-						_SVGDocumentController.SetMouseOver(this._savedMouseEventArgs);
+						_SVGDocumentController.SetMouseOver(ClientToSVG(this._savedMouseEventArgs));
 					}
 					_hoverCalled = true;
 				}
