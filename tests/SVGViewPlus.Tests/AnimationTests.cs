@@ -122,10 +122,16 @@ public class AnimationTests
     }
 
     [Fact]
-    public void AdditiveFromToAddsTheBaseValue()
+    public void AdditiveFromToAddsTheBaseValueAndNothingMoreOnARepeat()
     {
-        using (LiveView live = new LiveView("<rect id='r' x='50' width='20' height='20' fill='red'><animate attributeName='x' from='0' to='100' additive='sum' dur='2s' fill='freeze'/></rect>"))
+        using (LiveView live = new LiveView("<rect id='r' x='50' width='20' height='20' fill='red'><animate attributeName='x' from='0' to='100' additive='sum' dur='2s' fill='freeze'/></rect>" +
+            "<rect id='s' x='50' y='50' width='20' height='20' fill='red'><animate attributeName='x' from='0' to='40' additive='sum' repeatCount='3' dur='0.5s' fill='freeze'/></rect>"))
+        {
             Assert.True(LiveView.WaitFor(() => X(live, "r") > 120), "the base value was not added");
+            // By now the three repeats of s have ended; each ran from 50 to 90.
+            Thread.Sleep(500);
+            Assert.InRange(X(live, "s"), 89f, 91f);
+        }
     }
 
     [Theory]

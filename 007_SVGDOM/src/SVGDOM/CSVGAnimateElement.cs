@@ -906,10 +906,6 @@ namespace SVGDOM
                             _newValueAccumulatorG += _toValueG;
                             _newValueAccumulatorB += _toValueB;
                         }
-                    // Additive numbers also grow the accumulator by the to value on each new
-                    // iteration, on top of any accumulate step.
-                    if (_isAdditive)
-                        _newValueAccumulator += _toValue;
                     this._lastIterationCount = _iterationCount;
                 }
 
