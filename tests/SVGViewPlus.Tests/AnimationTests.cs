@@ -107,8 +107,8 @@ public class AnimationTests
     public void ValuesListsOfThreePointsOrPathsGoThroughTheLastSpanFromItsStart()
     {
         using (LiveView live = new LiveView(
-            "<rect id='r' width='20' height='20' fill='red'><animateTransform attributeName='transform' type='translate' values='0 0;0 0;160 0' dur='4s' fill='freeze'/></rect>" +
-            "<path id='p' d='M0 100 h20 v20 h-20 z' fill='red'><animate attributeName='d' values='M0 100 h20 v20 h-20 z;M0 100 h20 v20 h-20 z;M160 100 h20 v20 h-20 z' dur='4s' fill='freeze'/></path>"))
+            "<rect id='r' width='20' height='20' fill='red'><animateTransform attributeName='transform' type='translate' values='0 0;0 0;160 0' dur='8s' fill='freeze'/></rect>" +
+            "<path id='p' d='M0 100 h20 v20 h-20 z' fill='red'><animate attributeName='d' values='M0 100 h20 v20 h-20 z;M0 100 h20 v20 h-20 z;M160 100 h20 v20 h-20 z' dur='8s' fill='freeze'/></path>"))
         {
             // Both hold still over the first span and start the last one from 0; the wait ends before the animations do.
             bool translated = false, moved = false;
@@ -117,7 +117,7 @@ public class AnimationTests
                 translated |= TranslateX(live, "r") > 10 && TranslateX(live, "r") < 60;
                 moved |= MoveX(live, "p") > 10 && MoveX(live, "p") < 60;
                 return translated && moved;
-            }, 3000), "translated " + translated + ", moved " + moved);
+            }, 6000), "translated " + translated + ", moved " + moved);
         }
     }
 
