@@ -319,6 +319,16 @@ public class LoadTests
             view.src = file;
             AssertRed(view);
         });
+        // Read from a stream that cannot seek, such as an unzipping one, it loads as well.
+        MemoryStream zipped = new MemoryStream();
+        using (GZipStream gz = new GZipStream(zipped, CompressionMode.Compress, true))
+        {
+            byte[] body = File.ReadAllBytes(file);
+            gz.Write(body, 0, body.Length);
+        }
+        zipped.Position = 0;
+        Assert.True(new SVGServerSide().SaveAs(new MemoryStream(), new GZipStream(zipped, CompressionMode.Decompress), 100, 100, 96,
+            System.Drawing.Imaging.ImageFormat.Png, System.Drawing.Imaging.PixelFormat.Format32bppArgb));
     }
 
     [Fact]

@@ -462,6 +462,15 @@ namespace SVGDOM
 			XmlResolver = null;
 			this._rootElement = null; 
 			this.elementIdHashTable.Clear();
+			// A stream that cannot seek is read into memory first, so that the retry below can read
+			// it again from the start.
+			if (!stream.CanSeek)
+			{
+				MemoryStream copy = new MemoryStream();
+				stream.CopyTo(copy);
+				copy.Seek(0, SeekOrigin.Begin);
+				stream = copy;
+			}
 
 			try
 			{
