@@ -186,6 +186,33 @@ public class ViewTests
     }
 
     [Fact]
+    public void NodeListsAttributeMapsSplitTextAndNewDocumentsWorkThroughTheDomInterfaces()
+    {
+        using (LiveView live = new LiveView("<g id='g' xmlns:n='urn:n' n:a='1' a='2'><rect/>text</g><polygon id='p' points='0 0 10 0 10 10'/>"))
+        {
+            object[] seen = live.Run(() =>
+            {
+                ISvgDocument doc = live.View.SVGDocument;
+                IElement g = doc.getElementById("g");
+                IText text = (IText)g.lastChild;
+                IText rest = text.splitText(2);
+                INamedNodeMap attributes = g.attributes;
+                IDocument created = doc.implementation.createDocument("urn:y", "y:root", null);
+                IText createdText = (IText)created.documentElement.appendChild(created.createTextNode("ab"));
+                doc.getElementById("p").setAttribute("points", "0 0 20 0 20 20");
+                ISvgPolygonElement polygon = (ISvgPolygonElement)doc.getElementById("p");
+                return new object[] { g.childNodes.length, text.childNodes.length, doc.createProcessingInstruction("t", "d").childNodes.length,
+                    g.getElementsByTagNameNS("http://www.w3.org/2000/svg", "rect").length, text.data, rest.data, rest.parentNode == g,
+                    attributes.getNamedItem("b"), attributes.getNamedItemNS("urn:n", "a").nodeValue, attributes.removeNamedItemNS("urn:n", "a").nodeValue,
+                    g.getAttribute("a"), created.documentElement.nodeName, created.documentElement.namespaceURI, created.createAttribute("b").ownerDocument == created,
+                    createdText.splitText(1).data, polygon.points.getItem(1).x, polygon.animatedPoints.getItem(1).x };
+            });
+            // The split-off text is the sibling in the tree; the base points stay for a reset.
+            Assert.Equal(new object[] { 3ul, 0ul, 0ul, 1ul, "te", "xt", true, null, "1", "1", "2", "y:root", "urn:y", true, "b", 10f, 20f }, seen);
+        }
+    }
+
+    [Fact]
     public void AChangedLengthWithAUnitReshapesTheClipPathThatUsesIt()
     {
         using (LiveView live = new LiveView("<clipPath id='c'><ellipse id='e' cx='50' cy='50' rx='25' ry='25'/></clipPath>" +

@@ -75,9 +75,7 @@ namespace DOM
 		{
 			get
 			{
-				// The "as" cast gives null unless the XmlNodeList returned also implements
-				// INodeList.
-				return this.ChildNodes as INodeList;
+				return new CNodeList(this.ChildNodes);
 			}
 		}
 

@@ -82,7 +82,7 @@ namespace DOM
 		{
 			get
 			{
-				return this.ChildNodes as INodeList;
+				return new CNodeList(this.ChildNodes);
 			}
 		}
 

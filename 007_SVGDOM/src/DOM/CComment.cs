@@ -72,7 +72,7 @@ namespace DOM
 		{
 			get
 			{
-				return this.ChildNodes as INodeList;
+				return new CNodeList(this.ChildNodes);
 			}
 		}
 

@@ -9,9 +9,14 @@ namespace DOM
 
 		public DOM.IDocument createDocument(string namespaceURI, string qualifiedName, DocumentType doctype)
 		{
-			// All three arguments are ignored; the result is an empty document with no root
-			// element and no doctype.
-			return this.CreateDocument() as IDocument;
+			// The doctype is copied into the new document, because a node of another document
+			// cannot be inserted into it; the root element is created with the qualified name.
+			CDocument document = new CDocument();
+			if (doctype != null)
+				document.AppendChild(document.CreateDocumentType(doctype.name, doctype.publicId, doctype.systemId, doctype.internalSubset));
+			if (qualifiedName != null)
+				document.AppendChild(document.CreateElement(qualifiedName, namespaceURI));
+			return document;
 		}
 
 		public DOM.DocumentType createDocumentType(string qualifiedName, string publicId, string systemId)

@@ -3,11 +3,25 @@ using System;
 namespace DOM
 {
 	/// <summary>
-	/// Document that adds DOM-style methods on top of XmlDocument but does not declare IDocument,
-	/// so "as IDocument" casts elsewhere give null for it.
+	/// Document that adds DOM-style methods on top of XmlDocument. Its implementation is a
+	/// CDOMImplementation, and the elements and text nodes it creates are CElement and CText.
 	/// </summary>
-	public class CDocument : System.Xml.XmlDocument
+	public class CDocument : System.Xml.XmlDocument, IDocument
 	{
+		public CDocument() : base(new CDOMImplementation())
+		{
+		}
+
+		public override System.Xml.XmlElement CreateElement(string prefix, string localName, string namespaceURI)
+		{
+			return new CElement(prefix, localName, namespaceURI, this);
+		}
+
+		public override System.Xml.XmlText CreateTextNode(string text)
+		{
+			return new CText(text, this);
+		}
+
 		#region INode Members
 
 		public DOM.INode appendChild(DOM.INode newChild)
@@ -243,8 +257,8 @@ namespace DOM
 
 		public DOM.IElement createElementNS(string namespaceURI, string qualifiedName)
 		{
-			// The built-in CreateElement splits any "prefix:" itself; the result is IElement only
-			// if CreateElement is overridden to return CElement.
+			// The built-in CreateElement splits any "prefix:" itself and calls the override above,
+			// which returns a CElement.
 			return this.CreateElement(qualifiedName, namespaceURI) as IElement;
 		}
 

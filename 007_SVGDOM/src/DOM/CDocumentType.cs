@@ -75,7 +75,7 @@ namespace DOM
 		{
 			get
 			{
-				return this.ChildNodes as INodeList;
+				return new CNodeList(this.ChildNodes);
 			}
 		}
 

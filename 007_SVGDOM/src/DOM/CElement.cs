@@ -20,9 +20,7 @@ namespace DOM
 		{
 			get
 			{
-				// Always null, even when the element has attributes; use getAttribute or
-				// hasAttributes instead.
-				return null;
+				return new CNamedNodeMap(this.Attributes);
 			}
 		}
 
@@ -30,7 +28,7 @@ namespace DOM
 		{
 			get
 			{
-				return this.ChildNodes as INodeList;
+				return new CNodeList(this.ChildNodes);
 			}
 		}
 
@@ -218,8 +216,7 @@ namespace DOM
 
 		public DOM.INodeList getElementsByTagNameNS(string namespaceURI, string localName)
 		{
-			// The "as" cast gives null unless the list returned also implements INodeList.
-			return this.GetElementsByTagName(localName, namespaceURI) as INodeList;
+			return new CNodeList(this.GetElementsByTagName(localName, namespaceURI));
 		}
 
 		public bool hasAttribute(string name)

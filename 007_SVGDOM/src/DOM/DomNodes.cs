@@ -29,9 +29,10 @@ namespace DOM
 		public INode getNamedItem(string name)
 		{
 			// Each call builds a new CNode around the result, so two lookups of the same item give
-			// distinct wrappers. Compare the wrapped nodes, not the wrappers. GetNamedItem yields
-			// null when no item has that name.
-			return new CNode(xmlNamedNodeMap.GetNamedItem(name));
+			// distinct wrappers. Compare the wrapped nodes, not the wrappers. When no item has that
+			// name the result is null.
+			XmlNode node = xmlNamedNodeMap.GetNamedItem(name);
+			return node == null ? null : new CNode(node);
 		}
 		/// <summary>
 		/// DOM method
@@ -41,7 +42,8 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public INode getNamedItemNS(string namespaceURI, string localName)
 		{
-			return new CNode(xmlNamedNodeMap.GetNamedItem(localName));
+			XmlNode node = xmlNamedNodeMap.GetNamedItem(localName, namespaceURI);
+			return node == null ? null : new CNode(node);
 		}
 		/// <summary>
 		/// DOM method
@@ -51,9 +53,9 @@ namespace DOM
 		public INode item(ulong index)
 		{
 			// The ulong index is narrowed to int. In an unchecked build only the low 32 bits
-			// remain, so 4294967297 reads item 1. XmlNamedNodeMap.Item yields null for an index
-			// outside 0..Count-1.
-			return new CNode(xmlNamedNodeMap.Item((int)index));
+			// remain, so 4294967297 reads item 1. An index outside 0..Count-1 gives null.
+			XmlNode node = xmlNamedNodeMap.Item((int)index);
+			return node == null ? null : new CNode(node);
 		}
 		/// <summary>
 		/// DOM method
@@ -62,9 +64,10 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public INode removeNamedItem(string name)
 		{
-			// RemoveNamedItem yields null when no item has that name. The map shrinks by one only
-			// when a match is found.
-			return new CNode(xmlNamedNodeMap.RemoveNamedItem(name));
+			// The result is null when no item has that name. The map shrinks by one only when a
+			// match is found.
+			XmlNode node = xmlNamedNodeMap.RemoveNamedItem(name);
+			return node == null ? null : new CNode(node);
 		}
 		/// <summary>
 		/// DOM method
@@ -74,7 +77,8 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public INode removeNamedItemNS(string namespaceURI, string localName)
 		{
-			return new CNode(xmlNamedNodeMap.RemoveNamedItem(localName));
+			XmlNode node = xmlNamedNodeMap.RemoveNamedItem(localName, namespaceURI);
+			return node == null ? null : new CNode(node);
 		}
 		/// <summary>
 		/// DOM method
@@ -134,9 +138,9 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public INode item(ulong index)
 		{
-			// The index is narrowed to int as in the map, and the XmlNodeList indexer yields null
-			// past the end.
-			return new CNode(xmlNodeList[(int)index]);
+			// The index is narrowed to int as in the map, and past the end the result is null.
+			XmlNode node = xmlNodeList[(int)index];
+			return node == null ? null : new CNode(node);
 		}
 		/// <summary>
 		/// DOM read-only property
@@ -312,7 +316,7 @@ namespace DOM
 		{
 			get
 			{
-				return ChildNodes as INodeList;
+				return new CNodeList(ChildNodes);
 			}
 		} 
 		/// <summary>
@@ -647,10 +651,9 @@ namespace DOM
 		/// <returns>as defined in SVG spec</returns>
 		public IText splitText(ulong offset)
 		{
-			// SplitText leaves the first offset characters in this node. The returned CText is
-			// built from the split-off part through the copying constructor. Splitting "abcdef" at
-			// 2 leaves "ab" and returns "cdef".
-			return new CText(SplitText((int)offset));
+			// SplitText leaves the first offset characters in this node and returns the new sibling
+			// that holds the rest. Splitting "abcdef" at 2 leaves "ab" and returns "cdef".
+			return SplitText((int)offset) as IText;
 		}
 
 		/// <summary>
@@ -686,7 +689,7 @@ namespace DOM
 		{
 			get
 			{
-				return ChildNodes as INodeList;
+				return new CNodeList(ChildNodes);
 			}
 		} 
 		/// <summary>

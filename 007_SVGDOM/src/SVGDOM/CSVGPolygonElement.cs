@@ -10,8 +10,8 @@ namespace SVGDOM
 	internal class CSVGPolygonElement : CSVGVisibleShape, ISvgPolygonElement, ISvgElement, DOM.IXmlElement, Internal.ICachedPath
 	{
 		/// <summary>
-		/// In LoadPointValues this shares one array with _points, and Reset makes them share again;
-		/// a replaceItem on either list shows in both.
+		/// Loading the attribute makes this share one array with _points, and Reset makes them share
+		/// again; a replaceItem on either list then shows in both.
 		/// </summary>
 		private CSVGPointList _animatedPoints;
 		private GraphicsPath _graphicsPathForHitTest;
@@ -124,7 +124,11 @@ namespace SVGDOM
 			{
 				if (name == "points") 
 				{
+					// Only the animated list takes the change; the base list keeps the loaded
+					// points for Reset.
+					PointF[] basePoints = _points.points;
 					LoadPointValues(attributeValue);
+					_points.points = basePoints;
 					if (_graphicspath != null)
 					{
 						_graphicspath.Dispose();
