@@ -68,7 +68,6 @@ namespace SVGDOM
 			StringCollection stl = CSVGParse.StringListFromString(stringValues);
 			// An odd trailing value is dropped; for example "0 0 10 0 10" gives 2 points.
 			PointF[] p2 = new PointF[stl.Count/2];
-			points.clear();
 			_animatedPoints.clear();
 			int dest = 0;
 			// Moves in steps of two, since the i++ inside the body adds to the loop's own
@@ -87,9 +86,9 @@ namespace SVGDOM
 			_graphicsPathForHitTest.AddPolygon(p2);
 			// The bounding box follows the untransformed point coordinates.
 			_bbox = _graphicsPathForHitTest.GetBounds();			
-			// Both lists are given the same array instance.
+			// Only the animated list is filled here; a points change after the load leaves the base
+			// list for Reset.
 			_animatedPoints.points = p2;		
-			_points.points = p2;
 		}		
 
 		internal override SVGResult LoadSVGElementFromXMLNode(string attrName, string attrValue)
@@ -100,6 +99,8 @@ namespace SVGDOM
 				{
 					_points.clear();
 					LoadPointValues(attrValue);
+					// The base list is given the same array instance.
+					_points.points = _animatedPoints.points;
 				}
 				else 
 				{
@@ -124,11 +125,7 @@ namespace SVGDOM
 			{
 				if (name == "points") 
 				{
-					// Only the animated list takes the change; the base list keeps the loaded
-					// points for Reset.
-					PointF[] basePoints = _points.points;
 					LoadPointValues(attributeValue);
-					_points.points = basePoints;
 					if (_graphicspath != null)
 					{
 						_graphicspath.Dispose();
