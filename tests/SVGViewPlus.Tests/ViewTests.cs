@@ -201,14 +201,16 @@ public class ViewTests
                 IText createdText = (IText)created.documentElement.appendChild(created.createTextNode("ab"));
                 doc.getElementById("p").setAttribute("points", "0 0 20 0 20 20");
                 ISvgPolygonElement polygon = (ISvgPolygonElement)doc.getElementById("p");
+                Attr valued = created.createAttribute("b");
+                valued.value = "v";
                 return new object[] { g.childNodes.length, text.childNodes.length, doc.createProcessingInstruction("t", "d").childNodes.length,
                     g.getElementsByTagNameNS("http://www.w3.org/2000/svg", "rect").length, text.data, rest.data, rest.parentNode == g,
                     attributes.getNamedItem("b"), attributes.getNamedItemNS("urn:n", "a").nodeValue, attributes.removeNamedItemNS("urn:n", "a").nodeValue,
-                    g.getAttribute("a"), created.documentElement.nodeName, created.documentElement.namespaceURI, created.createAttribute("b").ownerDocument == created,
+                    g.getAttribute("a"), created.documentElement.nodeName, created.documentElement.namespaceURI, valued.ownerDocument == created, valued.childNodes.length,
                     createdText.splitText(1).data, polygon.points.getItem(1).x, polygon.animatedPoints.getItem(1).x };
             });
             // The split-off text is the sibling in the tree; the base points stay for a reset.
-            Assert.Equal(new object[] { 3ul, 0ul, 0ul, 1ul, "te", "xt", true, null, "1", "1", "2", "y:root", "urn:y", true, "b", 10f, 20f }, seen);
+            Assert.Equal(new object[] { 3ul, 0ul, 0ul, 1ul, "te", "xt", true, null, "1", "1", "2", "y:root", "urn:y", true, 1ul, "b", 10f, 20f }, seen);
         }
     }
 
